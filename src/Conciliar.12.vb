@@ -1,6 +1,6 @@
 Imports Excel = Microsoft.Office.Interop.Excel
 
-Module Conciliar
+Partial Module Conciliar
     Public Sub CopiarNoConciliados()
         ' Exit Do below means this body runs at most once. The loop only makes it skip when seguir
         ' is False or completo is True.

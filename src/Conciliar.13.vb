@@ -1,7 +1,7 @@
 Imports Microsoft.Office.Interop.Excel
 Imports Microsoft.Office.Core
 
-Module Conciliar
+Partial Module Conciliar
 
     Public Sub Totalizar()
         ' Return ends the first pass, so the body runs once, or never when seguir is False.

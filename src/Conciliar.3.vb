@@ -2,7 +2,7 @@ Imports System.Data.OleDb
 Imports Microsoft.Office.Interop
 Imports Microsoft.Office.Core
 
-Module Conciliar
+Partial Module Conciliar
     Sub CopiarHoja()
         ' The loop body runs at most once because it ends in Exit Do; when seguir is False nothing
         ' is done.

@@ -26,9 +26,9 @@ Partial Module Conciliar
             For i = 2 To totalfilas
                 ' Counts rows from 2 to totalfilas with the same D and E values and an empty M. A
                 ' row with an empty M counts itself, so a value above 1 marks a repeat.
-                hoja1(i, 15).Value = formula.CountIfs(hoja(hoja1(2, 4), hoja1(totalfilas, 4)), hoja1(i, 4).Value,
-                                        hoja(hoja1(2, 5), hoja1(totalfilas, 5)), hoja1(i, 5).Value,
-                                        hoja(hoja1(2, 13), hoja1(totalfilas, 13)), "")
+                hoja1(i, 15).Value = formula.CountIfs(hoja.Range(hoja1(2, 4), hoja1(totalfilas, 4)), hoja1(i, 4).Value,
+                                        hoja.Range(hoja1(2, 5), hoja1(totalfilas, 5)), hoja1(i, 5).Value,
+                                        hoja.Range(hoja1(2, 13), hoja1(totalfilas, 13)), "")
             Next
             Exit Do
         Loop

@@ -1,0 +1,45 @@
+' Stand-in for Excel's object model, not Excel itself (see Application.vb). This file: the Xl*
+' enumerations that Conciliar Banco names, with Excel's values.
+Namespace Microsoft.Office.Interop.Excel
+
+    Public Enum XlDirection
+        xlDown = -4121
+        xlToLeft = -4159
+        xlToRight = -4161
+        xlUp = -4162
+    End Enum
+
+    Public Enum XlCalculation
+        xlCalculationAutomatic = -4105
+        xlCalculationManual = -4135
+    End Enum
+
+    Public Enum XlSortOrder
+        xlAscending = 1
+        xlDescending = 2
+    End Enum
+
+    Public Enum XlSortDataOption
+        xlSortNormal = 0
+    End Enum
+
+    Public Enum XlYesNoGuess
+        xlGuess = 0
+        xlYes = 1
+        xlNo = 2
+    End Enum
+
+    Public Enum XlSortOrientation
+        xlSortColumns = 1
+        xlSortRows = 2
+    End Enum
+
+    Public Enum XlSortMethod
+        xlPinYin = 1
+    End Enum
+
+    Public Enum XlAutoFilterOperator
+        xlAnd = 1
+    End Enum
+
+End Namespace
