@@ -6,7 +6,7 @@ Imports Conciliar_Banco
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' Builds the workbooks the tests run on, sets the saved choices, and runs the host.
+''' Builds the workbooks the tests run on, sets the saved choices, runs the host and reads the result.
 ''' </summary>
 Friend Module Ayudas
 
@@ -16,7 +16,7 @@ Friend Module Ayudas
     End Function
 
     ''' <summary>A copy of the shipped workbook with these rows under the headers.</summary>
-    Function NuevoLibro(mayor As Object()(), extracto As Object()()) As String
+    Function NuevoLibro(mayor As Object()(), extracto As Object()(), Optional cambio As Action(Of XLWorkbook) = Nothing) As String
         Dim ruta = Path.Combine(Path.GetTempPath(), "conciliar-" & Guid.NewGuid().ToString("N") & ".xlsx")
         Using libro As New XLWorkbook(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ConciliarBanco.xlsx"))
             For Each par In {Tuple.Create("Mayor Contable", mayor), Tuple.Create("Extracto Bancario", extracto)}
@@ -27,6 +27,7 @@ Friend Module Ayudas
                     Next
                 Next
             Next
+            If cambio IsNot Nothing Then cambio(libro)
             libro.SaveAs(ruta)
         End Using
         Return ruta
@@ -56,10 +57,23 @@ Friend Module Ayudas
         Return New XLWorkbook(ruta)
     End Function
 
-    ''' <summary>The text of the sheet's column, rows 2 to the last used one.</summary>
-    Function Valores(libro As XLWorkbook, hoja As String, letra As String) As List(Of String)
-        Dim ultima = libro.Worksheet(hoja).LastRowUsed().RowNumber()
-        Return Enumerable.Range(2, Math.Max(0, ultima - 1)).Select(Function(f) libro.Worksheet(hoja).Cell(letra & f).GetFormattedString()).ToList()
+    Function Hojas(libro As XLWorkbook) As String()
+        Return libro.Worksheets.Select(Function(h) h.Name).ToArray()
+    End Function
+
+    ''' <summary>The rows of a sheet under its header as "D I G H J" texts: código, origen, debe,
+    ''' haber and, on the result sheets, the note of the run.</summary>
+    Function Filas(libro As XLWorkbook, hoja As String) As List(Of String)
+        Dim datos = libro.Worksheet(hoja)
+        Dim ultima = If(datos.LastRowUsed(), datos.Row(1)).RowNumber()
+        Return Enumerable.Range(2, ultima - 1).Select(
+            Function(f) String.Join(" ", "DIGHJ".Select(Function(c) datos.Cell(c & f).GetFormattedString())).Trim()).ToList()
+    End Function
+
+    ''' <summary>The note (column J after the run) of the Conciliados row of that origin and amount.</summary>
+    Function Nota(libro As XLWorkbook, origen As String, importe As Double) As String
+        Dim fila = libro.Worksheet("Conciliados").RowsUsed().First(Function(r) r.Cell("I").GetString() = origen AndAlso (r.Cell("G").Value = importe OrElse r.Cell("H").Value = importe))
+        Return fila.Cell("J").GetString()
     End Function
 
 End Module
