@@ -24,12 +24,13 @@ Public Class ConciliarTests
     <Fact>
     Public Sub ConciliarPairsTheRowsAndTotalsTheRowsLeftOver()
         Ajustes("0.50", 1, 2, 9)
-        Dim ruta = NuevoLibro(Mayor, Extracto)
+        Dim ruta = NuevoLibro(Mayor, Extracto, Sub(l) l.Worksheet("Extracto Bancario").Range("A1:I7").SetAutoFilter())
 
         Assert.Equal({"Proceso Terminado."}, Ejecutar(ruta, Nothing, "ButtonConciliar"))
 
         Using libro = Abrir(ruta)
             Assert.Equal({"Mayor Contable", "Extracto Bancario", "Conciliados", "No Conciliados"}, Hojas(libro))
+            Assert.False(libro.Worksheet("Extracto Bancario").AutoFilter.IsEnabled)
             Assert.Equal("CONCILIADO POR IMPORTES, CODIGOS, REFERENCIAS Y FECHAS IGUALES", Nota(libro, "MAYOR", 500))
             Assert.Equal("CONCILIADO POR IMPORTES, CODIGOS, REFERENCIAS Y FECHAS IGUALES", Nota(libro, "EXTRACTO", 500))
             Assert.Equal("CONCILIADO POR IMPORTES, CODIGOS Y REFERENCIAS IGUALES", Nota(libro, "EXTRACTO", 120))

@@ -111,15 +111,7 @@ Namespace Microsoft.Office.Interop.Excel
         Private Shared ReadOnly azar As New Random()
 
         Public Function Max(ParamArray Args() As Object) As Double
-            Dim numeros As New List(Of Double)
-            For Each arg In Args
-                If TypeOf arg Is Range Then
-                    numeros.AddRange(From v In CType(arg, Range).CellValues() Where IsNumber(v) Select ToNumber(v))
-                ElseIf arg IsNot Nothing Then
-                    numeros.Add(CDbl(arg))
-                End If
-            Next
-            Return If(numeros.Count = 0, 0, numeros.Max())
+            Return Args.Max(Function(arg) CDbl(arg))
         End Function
 
         ''' <summary>Rounds half away from zero on the decimal value, as Excel does (2.675 gives 2.68).</summary>
@@ -142,10 +134,10 @@ Namespace Microsoft.Office.Interop.Excel
             Return total
         End Function
 
-        ''' <summary>Adds the numbers of Arg3 (or Arg1) where Arg1 meets the criterion.</summary>
-        Public Function SumIf(Arg1 As Object, Arg2 As Object, Optional Arg3 As Object = Nothing) As Double
+        ''' <summary>Adds the numbers of Arg3 where Arg1 meets the criterion.</summary>
+        Public Function SumIf(Arg1 As Object, Arg2 As Object, Arg3 As Object) As Double
             Dim criterios = CType(Arg1, Range).CellValues().ToList()
-            Dim sumandos = CType(If(Arg3, Arg1), Range).CellValues().ToList()
+            Dim sumandos = CType(Arg3, Range).CellValues().ToList()
             Dim total As Double = 0
             For posicion = 0 To criterios.Count - 1
                 If Matches(criterios(posicion), Arg2) AndAlso IsNumber(sumandos(posicion)) Then total += ToNumber(sumandos(posicion))
@@ -157,29 +149,16 @@ Namespace Microsoft.Office.Interop.Excel
             Return azar.Next(CInt(Arg1), CInt(Arg2) + 1)
         End Function
 
-        ''' <summary>Excel's criteria: an equal value, text without case, "" for a blank cell, and a
-        ''' leading =, &lt;&gt;, &lt;, &lt;=, &gt; or &gt;= comparing numbers.</summary>
+        ''' <summary>Excel's criteria: an equal value, text without case, "" for a blank cell, and
+        ''' "&lt;=" or "&gt;=" before a number.</summary>
         Friend Shared Function Matches(valor As Object, criterio As Object) As Boolean
             If TypeOf criterio IsNot String AndAlso criterio IsNot Nothing Then Return IsNumber(valor) AndAlso ToNumber(valor) = ToNumber(criterio)
             Dim texto = CStr(criterio)
-            Dim operador = {"<=", ">=", "<>", "<", ">", "="}.FirstOrDefault(Function(o) texto.StartsWith(o))
-            If operador IsNot Nothing Then texto = texto.Substring(operador.Length)
-            Dim numero As Double
-            If texto = "" Then
-                Return (valor Is Nothing) <> (operador = "<>")
-            ElseIf Double.TryParse(texto, NumberStyles.Float, CultureInfo.CurrentCulture, numero) Then
-                If Not IsNumber(valor) Then Return operador = "<>"
-                Select Case operador
-                    Case "<=" : Return ToNumber(valor) <= numero
-                    Case ">=" : Return ToNumber(valor) >= numero
-                    Case "<" : Return ToNumber(valor) < numero
-                    Case ">" : Return ToNumber(valor) > numero
-                    Case "<>" : Return ToNumber(valor) <> numero
-                    Case Else : Return ToNumber(valor) = numero
-                End Select
-            End If
-            Dim igual = TypeOf valor Is String AndAlso String.Compare(CStr(valor), texto, StringComparison.CurrentCultureIgnoreCase) = 0
-            Return igual <> (operador = "<>")
+            If texto = "" Then Return valor Is Nothing
+            Dim operador = {"<=", ">="}.FirstOrDefault(Function(o) texto.StartsWith(o))
+            If operador Is Nothing Then Return TypeOf valor Is String AndAlso String.Compare(CStr(valor), texto, StringComparison.CurrentCultureIgnoreCase) = 0
+            Dim limite = Double.Parse(texto.Substring(operador.Length), CultureInfo.CurrentCulture)
+            Return IsNumber(valor) AndAlso If(operador = "<=", ToNumber(valor) <= limite, ToNumber(valor) >= limite)
         End Function
 
         Friend Shared Function IsNumber(valor As Object) As Boolean

@@ -3,9 +3,6 @@
 Namespace Microsoft.Office.Interop.Excel
 
     Public Enum XlDirection
-        xlDown = -4121
-        xlToLeft = -4159
-        xlToRight = -4161
         xlUp = -4162
     End Enum
 
@@ -16,7 +13,6 @@ Namespace Microsoft.Office.Interop.Excel
 
     Public Enum XlSortOrder
         xlAscending = 1
-        xlDescending = 2
     End Enum
 
     Public Enum XlSortDataOption
@@ -24,7 +20,6 @@ Namespace Microsoft.Office.Interop.Excel
     End Enum
 
     Public Enum XlYesNoGuess
-        xlGuess = 0
         xlYes = 1
         xlNo = 2
     End Enum

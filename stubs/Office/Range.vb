@@ -76,21 +76,13 @@ Namespace Microsoft.Office.Interop.Excel
             End Set
         End Property
 
-        Public Property Formula As Object
-            Get
-                Dim celda = Owner.Sheet.Cell(R1, C1)
-                Return If(celda.HasFormula, "=" & celda.FormulaA1, Value)
-            End Get
+        Public WriteOnly Property Formula As Object
             Set(value As Object)
                 Me.Value = value
             End Set
         End Property
 
-        Public Property FormulaR1C1 As Object
-            Get
-                Dim celda = Owner.Sheet.Cell(R1, C1)
-                Return If(celda.HasFormula, "=" & celda.FormulaR1C1, Value)
-            End Get
+        Public WriteOnly Property FormulaR1C1 As Object
             Set(value As Object)
                 Me.Value = value
             End Set
@@ -118,28 +110,20 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
         End Property
 
-        ''' <summary>Ctrl+arrow from the first cell: to the edge of the block of filled cells, or to
-        ''' the next filled cell, or to the sheet's edge.</summary>
+        ''' <summary>Ctrl+Up from the first cell: to the top of the block of filled cells it is in, or
+        ''' up to the next filled cell, or to row 1.</summary>
         Public ReadOnly Property [End](Direction As XlDirection) As Range
             Get
-                Dim vertical = Direction = XlDirection.xlUp OrElse Direction = XlDirection.xlDown
-                Dim paso = If(Direction = XlDirection.xlUp OrElse Direction = XlDirection.xlToLeft, -1, 1)
-                Dim posicion = If(vertical, R1, C1)
-                Dim limite = If(paso < 0, 1, If(vertical, Application.MaxRows, Application.MaxColumns))
-                Dim llenas = New HashSet(Of Integer)(If(vertical,
-                    Owner.Sheet.Column(C1).CellsUsed(XLCellsUsedOptions.Contents).Select(Function(c) c.Address.RowNumber),
-                    Owner.Sheet.Row(R1).CellsUsed(XLCellsUsedOptions.Contents).Select(Function(c) c.Address.ColumnNumber)))
-                If posicion <> limite Then
-                    If llenas.Contains(posicion) AndAlso llenas.Contains(posicion + paso) Then
-                        While posicion <> limite AndAlso llenas.Contains(posicion + paso)
-                            posicion += paso
-                        End While
-                    Else
-                        Dim siguientes = llenas.Where(Function(p) (p - posicion) * paso > 0)
-                        posicion = If(siguientes.Any(), If(paso < 0, siguientes.Max(), siguientes.Min()), limite)
-                    End If
+                Dim llenas = New HashSet(Of Integer)(Owner.Sheet.Column(C1).CellsUsed(XLCellsUsedOptions.Contents).Select(Function(c) c.Address.RowNumber))
+                Dim fila = R1
+                If llenas.Contains(fila) AndAlso llenas.Contains(fila - 1) Then
+                    While llenas.Contains(fila - 1)
+                        fila -= 1
+                    End While
+                Else
+                    fila = llenas.Where(Function(f) f < R1).DefaultIfEmpty(1).Max()
                 End If
-                Return If(vertical, New Range(Owner, posicion, C1, posicion, C1), New Range(Owner, R1, posicion, R1, posicion))
+                Return New Range(Owner, fila, C1, fila, C1)
             End Get
         End Property
 
@@ -185,10 +169,7 @@ Namespace Microsoft.Office.Interop.Excel
         End Property
 
         ''' <summary>Hides or shows the rows (of a Rows range) or the columns (of a Columns range).</summary>
-        Public Property Hidden As Boolean
-            Get
-                Return If(kind = RangeKind.Columns, Owner.Sheet.Column(C1).IsHidden, Owner.Sheet.Row(R1).IsHidden)
-            End Get
+        Public WriteOnly Property Hidden As Boolean
             Set(value As Boolean)
                 If kind = RangeKind.Columns Then
                     For Each columna In Owner.Sheet.Columns().Where(Function(c) c.ColumnNumber() >= C1 AndAlso c.ColumnNumber() <= C2).ToList()

@@ -100,12 +100,11 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
         End Property
 
-        ''' <summary>All columns, or those that Index names ("I", "A:N" or a number).</summary>
+        ''' <summary>All columns, or those that Index names ("I", "A:N").</summary>
         Public ReadOnly Property Columns(Optional Index As Object = Nothing) As Range
             Get
                 If Index Is Nothing Then Return New Range(Me, 1, 1, Application.MaxRows, Application.MaxColumns, RangeKind.Columns)
-                Dim zona = If(TypeOf Index Is String, Parse(CStr(Index)), New Range(Me, 1, CInt(Index), Application.MaxRows, CInt(Index)))
-                Return zona.EntireColumn
+                Return Parse(CStr(Index)).EntireColumn
             End Get
         End Property
 
@@ -181,9 +180,9 @@ Namespace Microsoft.Office.Interop.Excel
             zona = Rng
         End Sub
 
-        ''' <summary>Sorts whole rows of the range (values, formulas, colours and links move together).
-        ''' Ascending puts numbers before text and text without case; blanks always go last. Rows
-        ''' equal on every key keep their order.</summary>
+        ''' <summary>Sorts whole rows of the range ascending (values, formulas, colours and links move
+        ''' together): numbers before text, text without case, blanks last. Rows equal on every key
+        ''' keep their order.</summary>
         Public Sub Apply()
             Dim primera = zona.R1 + If(Header = XlYesNoGuess.xlYes, 1, 0)
             Dim ultima = Math.Min(zona.R2, hoja.LastRow(zona.C1, zona.C2))
@@ -193,7 +192,7 @@ Namespace Microsoft.Office.Interop.Excel
             Dim orden = filas.OrderBy(Function(f) f, Comparer(Of Integer).Create(
                 Function(a, b)
                     For k = 0 To SortFields.Items.Count - 1
-                        Dim resultado = Compare(claves(a)(k), claves(b)(k), SortFields.Items(k).Order = XlSortOrder.xlDescending)
+                        Dim resultado = Compare(claves(a)(k), claves(b)(k))
                         If resultado <> 0 Then Return resultado
                     Next
                     Return 0
@@ -207,18 +206,11 @@ Namespace Microsoft.Office.Interop.Excel
             copia.Delete()
         End Sub
 
-        Private Function Compare(a As Object, b As Object, descendente As Boolean) As Integer
+        Private Function Compare(a As Object, b As Object) As Integer
             If a Is Nothing OrElse b Is Nothing Then Return If(a Is Nothing, 1, 0) - If(b Is Nothing, 1, 0)
-            Dim rangoA = Rank(a), rangoB = Rank(b)
-            Dim resultado As Integer
-            If rangoA <> rangoB Then
-                resultado = rangoA.CompareTo(rangoB)
-            ElseIf rangoA = 0 Then
-                resultado = WorksheetFunction.ToNumber(a).CompareTo(WorksheetFunction.ToNumber(b))
-            Else
-                resultado = String.Compare(CStr(a), CStr(b), CultureInfo.CurrentCulture, If(MatchCase, CompareOptions.None, CompareOptions.IgnoreCase))
-            End If
-            Return If(descendente, -resultado, resultado)
+            If Rank(a) <> Rank(b) Then Return Rank(a).CompareTo(Rank(b))
+            If Rank(a) = 0 Then Return WorksheetFunction.ToNumber(a).CompareTo(WorksheetFunction.ToNumber(b))
+            Return String.Compare(CStr(a), CStr(b), CultureInfo.CurrentCulture, If(MatchCase, CompareOptions.None, CompareOptions.IgnoreCase))
         End Function
 
         ''' <summary>Excel's order of types: numbers, text, logical values.</summary>
@@ -235,7 +227,7 @@ Namespace Microsoft.Office.Interop.Excel
         End Sub
 
         Public Function Add(Key As Range, Optional SortOn As Object = Nothing, Optional Order As Object = XlSortOrder.xlAscending, Optional CustomOrder As Object = Nothing, Optional DataOption As Object = XlSortDataOption.xlSortNormal) As SortField
-            Dim campo = New SortField With {.Key = Key, .Order = CType(Order, XlSortOrder)}
+            Dim campo = New SortField With {.Key = Key}
             Items.Add(campo)
             Return campo
         End Function
@@ -243,7 +235,6 @@ Namespace Microsoft.Office.Interop.Excel
 
     Public Class SortField
         Friend Key As Range
-        Friend Order As XlSortOrder
     End Class
 
 End Namespace
