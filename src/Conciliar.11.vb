@@ -66,11 +66,11 @@ Partial Module Conciliar
                 End If
             Next
 
-            ' This is recomputed because the previous pass may have filled column M further down.
-            NFilas = Globals.ThisWorkbook.Worksheets("Conciliados").Range("M" & Globals.ThisWorkbook.Application.Rows.Count).End(Excel.XlDirection.xlUp).Row + 1
+            ' The first pass may have labelled a group below unlabelled ones, so this pass starts where
+            ' it did and passes over the groups that already have a label in M.
             For i = NFilas To totalfilas
                 ValorRepetido = row(i, 15).Value
-                If ValorRepetido >= 2 Then
+                If ValorRepetido >= 2 And row(i, 13).Value = vbNullString Then
                     For j = i To i + ValorRepetido - 1
                         ' This pass crosses the columns the other way: EXTRACTO uses column H and
                         ' MAYOR uses column G.
@@ -98,10 +98,9 @@ Partial Module Conciliar
                 totalfilas = Globals.ThisWorkbook.Worksheets("Conciliados").Range("G" & Globals.ThisWorkbook.Application.Rows.Count).End(Excel.XlDirection.xlUp).Row
 
 
-                NFilas = Globals.ThisWorkbook.Worksheets("Conciliados").Range("M" & Globals.ThisWorkbook.Application.Rows.Count).End(Excel.XlDirection.xlUp).Row + 1
                 For i = NFilas To totalfilas
                     ValorRepetido = row(i, 15).Value
-                    If ValorRepetido >= 2 Then
+                    If ValorRepetido >= 2 And row(i, 13).Value = vbNullString Then
                         For j = i To i + ValorRepetido - 1
                             saldo = formula.SumIf(Hoja2.Range(row(i, 9), row(i + ValorRepetido - 1, 9)), "EXTRACTO", Hoja2.Range(row(i, 7), row(i + ValorRepetido - 1, 7)))
                             saldoMayor = formula.SumIf(Hoja2.Range(row(i, 9), row(i + ValorRepetido - 1, 9)), "MAYOR", Hoja2.Range(row(i, 8), row(i + ValorRepetido - 1, 8)))
@@ -127,10 +126,9 @@ Partial Module Conciliar
                     End If
                 Next
 
-                NFilas = Globals.ThisWorkbook.Worksheets("Conciliados").Range("M" & Globals.ThisWorkbook.Application.Rows.Count).End(Excel.XlDirection.xlUp).Row + 1
                 For i = NFilas To totalfilas
                     ValorRepetido = row(i, 15).Value
-                    If ValorRepetido >= 2 Then
+                    If ValorRepetido >= 2 And row(i, 13).Value = vbNullString Then
                         For j = i To i + ValorRepetido - 1
                             abono = formula.SumIf(Hoja2.Range(row(i, 9), row(i + ValorRepetido - 1, 9)), "EXTRACTO", Hoja2.Range(row(i, 8), row(i + ValorRepetido - 1, 8)))
                             saldoMayor = formula.SumIf(Hoja2.Range(row(i, 9), row(i + ValorRepetido - 1, 9)), "MAYOR", Hoja2.Range(row(i, 7), row(i + ValorRepetido - 1, 7)))

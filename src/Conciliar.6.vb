@@ -13,7 +13,6 @@ Partial Module Conciliar
         ' nothing happens if seguir is False on entry.
         Do While seguir = True
             ' Buscar la fila de inicio.
-            On Error Resume Next
             Globals.ThisWorkbook.Activate()
             With CType(Globals.ThisWorkbook.Worksheets("Conciliados").Cells, Excel.Range)
                 ' This is the same "Conciliados" sheet whose cells the With block reads. It is

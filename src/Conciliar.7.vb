@@ -89,11 +89,11 @@ Partial Module Conciliar
 
                 If contador >= 2 And contador = contador2 Then
 
-                    ' The run is taken to start at row i. For example, i = 5 and contador = 3
-                    ' colours rows 5 to 7.
-                    contadorbusqueda = contador + i - 1
+                    ' The run is the matched rows, which end just above the row j that stopped the
+                    ' scan. For example, j = 8 and contador = 3 colours rows 5 to 7.
+                    contadorbusqueda = j - 1
 
-                    For j = i To contadorbusqueda
+                    For j = j - contador To contadorbusqueda
 
                         'Las coicidencias se marcan en amarillo
                         If rangoconciliados(j, 7).Value <> 0 Then
@@ -102,19 +102,14 @@ Partial Module Conciliar
                             rangoconciliados(j, 7).Interior.ColorIndex = 6
                         End If
                     Next
-                    ' Moves i past the matched rows so they are not used as the start of a new
-                    ' run.
-                    i += contador2 - 1
+                    ' Moves i to the last matched row, so Next starts a new run after them.
+                    i = contadorbusqueda
                 Else
 
                     'Si no se encontro ninguna combinacion se pasa a la siguiente celda y se vuelve a inicializar al valor de j aumentado
                     i = j - 1
 
                 End If
-
-                'Se aumenta el valor de la celda
-
-                i += 1
 
             Next
 
@@ -164,24 +159,21 @@ Partial Module Conciliar
 
                 If contador >= 2 And contador = contador2 Then
 
-                    contadorbusqueda = contador + i - 1
+                    contadorbusqueda = j - 1
 
-                    For j = i To contadorbusqueda
+                    For j = j - contador To contadorbusqueda
 
                         'Las coicidencias se marcan en amarillo
                         If rangoconciliados(j, 8).Value <> 0 Then
                             rangoconciliados(j, 8).Interior.ColorIndex = 6
                         End If
                     Next
-                    i += contador2 - 1
+                    i = contadorbusqueda
                 Else
 
                     'Si no se encontro ninguna combinacion se pasa a la siguiente celda y se vuelve a inicializar al valor de j aumentado
                     i = j - 1
                 End If
-
-                'Se aumenta el valor de la celda
-                i += 1
 
             Next
 

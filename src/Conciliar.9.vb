@@ -88,14 +88,13 @@ Partial Module Conciliar
             If ValorTolerancia > 0 Then
                 Globals.ThisWorkbook.Worksheets("Conciliados").Activate()
 
-                ' The bounds are recomputed because the exact passes wrote labels into column M.
-                ' The tolerance passes therefore start after the last group labelled so far.
+                ' The exact passes may have labelled groups below unlabelled ones, so the tolerance
+                ' passes start where they did and pass over the groups that already have a label in M.
                 totalfilas = Globals.ThisWorkbook.Worksheets("Conciliados").Range("G" & Globals.ThisWorkbook.Application.Rows.Count).End(Excel.XlDirection.xlUp).Row
-                InicioSumandos = Globals.ThisWorkbook.Worksheets("Conciliados").Range("M" & Globals.ThisWorkbook.Application.Rows.Count).End(Excel.XlDirection.xlUp).Row + 1
 
                 For i = InicioSumandos To totalfilas
                     ValorRepetido = ThisSheet(i, 15).value
-                    If ValorRepetido >= 2 Then
+                    If ValorRepetido >= 2 And ThisSheet(i, 13).value = vbNullString Then
                         For j = i To i + ValorRepetido - 1
                             sumadebitosextracto = formula.SumIf(ws.Range(ThisSheet(i, 9), ThisSheet(i + ValorRepetido - 1, 9)), "EXTRACTO", ws.Range(ThisSheet(i, 7), ThisSheet(i + ValorRepetido - 1, 7)))
                             sumadebitosnegativo = formula.SumIf(ws.Range(ThisSheet(i, 9), ThisSheet(i + ValorRepetido - 1, 9)), "MAYOR", ws.Range(ThisSheet(i, 8), ThisSheet(i + ValorRepetido - 1, 8)))
@@ -126,7 +125,7 @@ Partial Module Conciliar
                 For i = InicioSumandos To totalfilas
                     ValorRepetido = ThisSheet(i, 15).value
 
-                    If ValorRepetido >= 2 Then
+                    If ValorRepetido >= 2 And ThisSheet(i, 13).value = vbNullString Then
                         For j = i To i + ValorRepetido - 1
                             sumadebitosextracto = formula.SumIf(ws.Range(ThisSheet(i, 9), ThisSheet(i + ValorRepetido - 1, 9)), "EXTRACTO", ws.Range(ThisSheet(i, 8), ThisSheet(i + ValorRepetido - 1, 8)))
                             sumadebitosnegativo = formula.SumIf(ws.Range(ThisSheet(i, 9), ThisSheet(i + ValorRepetido - 1, 9)), "MAYOR", ws.Range(ThisSheet(i, 7), ThisSheet(i + ValorRepetido - 1, 7)))

@@ -239,17 +239,17 @@ Public Class RibbonConciliar
         Globals.ThisWorkbook.Application.ScreenUpdating = False
         Globals.ThisWorkbook.Application.Calculation = Excel.XlCalculation.xlCalculationManual
         Globals.ThisWorkbook.Application.EnableEvents = False
-        Globals.ThisWorkbook.Activate()
-        ' Saves the workbook as it is before the run changes it. The save in Finally then also
-        ' keeps whatever state a failed run left behind.
-        Globals.ThisWorkbook.Save()
-        ' Worksheet.Delete asks the user to confirm unless DisplayAlerts is False. Keep this
-        ' before the deletions below.
-        Globals.ThisWorkbook.Application.DisplayAlerts = False
-        ' Numbers are read and written with the Windows regional decimal and thousands separators,
-        ' not Excel's own settings.
-        Globals.ThisWorkbook.Application.UseSystemSeparators = True
         Try
+            Globals.ThisWorkbook.Activate()
+            ' Saves the workbook as it is before the run changes it. The save in Finally then also
+            ' keeps whatever state a failed run left behind.
+            Globals.ThisWorkbook.Save()
+            ' Worksheet.Delete asks the user to confirm unless DisplayAlerts is False. Keep this
+            ' before the deletions below.
+            Globals.ThisWorkbook.Application.DisplayAlerts = False
+            ' Numbers are read and written with the Windows regional decimal and thousands separators,
+            ' not Excel's own settings.
+            Globals.ThisWorkbook.Application.UseSystemSeparators = True
 
             ' Below 2 the reconciliation runs. At 2 or more it is skipped, and the output sheets
             ' "Conciliados", "No Conciliados" and "Reporte" are deleted if present.
@@ -340,11 +340,12 @@ Public Class RibbonConciliar
             Call Excepciones.FaltaHojas()
         Catch ex As TypeInitializationException
             Call Excepciones.FaltaHojas()
+        Finally
+            Globals.ThisWorkbook.Application.ScreenUpdating = True
+            Globals.ThisWorkbook.Application.Calculation = Excel.XlCalculation.xlCalculationAutomatic
+            Globals.ThisWorkbook.Application.EnableEvents = True
+            Globals.ThisWorkbook.Application.DisplayAlerts = True
         End Try
-        Globals.ThisWorkbook.Application.ScreenUpdating = True
-        Globals.ThisWorkbook.Application.Calculation = Excel.XlCalculation.xlCalculationAutomatic
-        Globals.ThisWorkbook.Application.EnableEvents = True
-        Globals.ThisWorkbook.Application.DisplayAlerts = True
     End Sub
     Private Sub ButtonLimpiarHoja_Click(sender As Object, e As RibbonControlEventArgs) Handles ButtonLimpiarHoja.Click
         Globals.ThisWorkbook.Application.ScreenUpdating = False
@@ -357,22 +358,26 @@ Public Class RibbonConciliar
             Call Excepciones.FaltaHojas()
         Catch ex As TypeInitializationException
             Call Excepciones.FaltaHojas()
+        Finally
+            Globals.ThisWorkbook.Application.ScreenUpdating = True
+            Globals.ThisWorkbook.Application.Calculation = Excel.XlCalculation.xlCalculationAutomatic
+            Globals.ThisWorkbook.Application.EnableEvents = True
+            Globals.ThisWorkbook.Application.DisplayAlerts = True
         End Try
-        Globals.ThisWorkbook.Application.ScreenUpdating = True
-        Globals.ThisWorkbook.Application.Calculation = Excel.XlCalculation.xlCalculationAutomatic
-        Globals.ThisWorkbook.Application.EnableEvents = True
-        Globals.ThisWorkbook.Application.DisplayAlerts = True
     End Sub
     Private Sub ButtonEliminarFilas_Click(sender As Object, e As RibbonControlEventArgs) Handles ButtonEliminarFilas.Click
         Globals.ThisWorkbook.Application.ScreenUpdating = False
         Globals.ThisWorkbook.Application.Calculation = Excel.XlCalculation.xlCalculationManual
         Globals.ThisWorkbook.Application.EnableEvents = False
         Globals.ThisWorkbook.Application.DisplayAlerts = False
-        PrepararLibro.EliminarFilasVacias()
-        Globals.ThisWorkbook.Application.ScreenUpdating = True
-        Globals.ThisWorkbook.Application.Calculation = Excel.XlCalculation.xlCalculationAutomatic
-        Globals.ThisWorkbook.Application.EnableEvents = True
-        Globals.ThisWorkbook.Application.DisplayAlerts = True
+        Try
+            PrepararLibro.EliminarFilasVacias()
+        Finally
+            Globals.ThisWorkbook.Application.ScreenUpdating = True
+            Globals.ThisWorkbook.Application.Calculation = Excel.XlCalculation.xlCalculationAutomatic
+            Globals.ThisWorkbook.Application.EnableEvents = True
+            Globals.ThisWorkbook.Application.DisplayAlerts = True
+        End Try
     End Sub
 
     Private Sub ButtonReporte_Click(sender As Object, e As RibbonControlEventArgs) Handles ButtonReporte.Click

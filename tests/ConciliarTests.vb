@@ -140,20 +140,53 @@ Public Class ConciliarTests
         End Using
     End Sub
 
+    ''' <summary>Two ledger rows against one statement row for each código, in this order: 100 adds
+    ''' up with the sides crossed (ledger G, statement H), 200 crossed within the tolerance, 300
+    ''' adds up (statement G, ledger H), 400 within the tolerance. A pass that marks a group still
+    ''' leaves the next passes the unmarked groups above it.</summary>
+    <Theory>
+    <InlineData(8, "PARCIAL POR REFERENCIAS Y CODIGOS IGUALES", "PARCIAL POR REFERENCIAS Y CODIGOS IGUALES")>
+    <InlineData(9, "PARCIAL POR REFERENCIAS, CODIGOS, Y FECHAS IGUALES", "PARCIAL POR REFERENCIAS, CODIGOS Y FECHAS IGUALES")>
+    Public Sub EverySumPassReachesTheGroupsLeftAboveAMarkedOne(criterio As Integer, cruzada As String, directa As String)
+        Dim mayor = {Movimiento("2026-11-10", 100, "R", 60, 0, 0), Movimiento("2026-11-10", 100, "R", 40, 0, 0),
+                     Movimiento("2026-11-10", 200, "R", 10, 0, 0), Movimiento("2026-11-10", 200, "R", 15, 0, 0),
+                     Movimiento("2026-11-10", 300, "R", 0, 30, 0), Movimiento("2026-11-10", 300, "R", 0, 45, 0),
+                     Movimiento("2026-11-10", 400, "R", 0, 20, 0), Movimiento("2026-11-10", 400, "R", 0, 35, 0)}
+        Dim extracto = {Movimiento("2026-11-10", 100, "R", 0, 100, 0), Movimiento("2026-11-10", 200, "R", 0, 25.2, 0),
+                        Movimiento("2026-11-10", 300, "R", 75, 0, 0), Movimiento("2026-11-10", 400, "R", 55.3, 0, 0)}
+        Ajustes("0.50", criterio)
+        Dim ruta = NuevoLibro(mayor, extracto)
+
+        Ejecutar(ruta, Nothing, "ButtonConciliar")
+
+        Using libro = Abrir(ruta)
+            Dim esperadas = {cruzada, cruzada & ", CON TOLERANCIA", directa, directa & ", CON TOLERANCIA"}
+            Assert.Equal(esperadas, {100.0, 25.2, 75.0, 55.3}.Select(Function(importe) Nota(libro, "EXTRACTO", importe)))
+            Assert.Equal(esperadas, {60.0, 10.0, 30.0, 20.0}.Select(Function(importe) Nota(libro, "MAYOR", importe)))
+        End Using
+    End Sub
+
+    ''' <summary>Ledger haber 50.00, 50.40 and 50.80, debe 60.00, 60.40 and 60.80, and the statement
+    ''' pairs with each 50.80 and 60.80; 100.80 is within the tolerance of 100.40, not of 100.00.</summary>
     <Fact>
     Public Sub RepeatedAmountsAreMarked()
-        Dim mayor = {40.0, 40.0, 250.0, 250.0, 900.0}.Select(Function(v) Movimiento("2026-11-10", 11, "X", v, 0, 0)).ToArray()
-        Ajustes("0", 6)
-        Dim ruta = NuevoLibro(mayor, {Movimiento("2026-11-10", 11, "X", 0, 250, 0)})
+        Dim mayor = {40.0, 40.0, -50.0, -50.4, -50.8, 60.0, 60.4, 60.8, 100.0, 100.4, 100.8, 200.0, 250.0, 250.0, 900.0}.
+            Select(Function(v) Movimiento("2026-11-10", 11, "X", Math.Max(v, 0), Math.Max(-v, 0), 0)).ToArray()
+        Dim extracto = {Movimiento("2026-11-10", 11, "X", 50.8, 0, 0), Movimiento("2026-11-10", 11, "X", 0, 60.8, 0), Movimiento("2026-11-10", 11, "X", 0, 250, 0)}
+        Ajustes("0.50", 6)
+        Dim ruta = NuevoLibro(mayor, extracto)
 
         Ejecutar(ruta, Nothing, "ButtonConciliar")
 
         Using libro = Abrir(ruta)
             Dim relleno = Function(importe As Double) libro.Worksheet("Conciliados").RowsUsed().
-                Where(Function(r) r.Cell("I").GetString() = "MAYOR" AndAlso r.Cell("G").Value = importe).
-                Select(Function(r) If(r.Cell("G").Style.Fill.PatternType = XLFillPatternValues.None, 0, r.Cell("G").Style.Fill.BackgroundColor.Indexed - 7)).ToArray()
-            ' Red: the amount repeats in G; yellow: a run of unpaired rows with the same amount.
+                Where(Function(r) r.Cell("I").GetString() = "MAYOR").SelectMany(Function(r) {r.Cell("G"), r.Cell("H")}).
+                Where(Function(c) c.Value = importe).
+                Select(Function(c) If(c.Style.Fill.PatternType = XLFillPatternValues.None, 0, c.Style.Fill.BackgroundColor.Indexed - 7)).ToArray()
+            ' Red: the amount repeats in its column; yellow: a run of unpaired rows within the tolerance.
             Assert.Equal({6, 6}, relleno(40))
+            Assert.Equal({6, 6, 0, 6, 6, 0}, {50.0, 50.4, 50.8, 60.0, 60.4, 60.8}.SelectMany(relleno))
+            Assert.Equal({6, 6, 6, 0}, {100.0, 100.4, 100.8, 200.0}.SelectMany(relleno))
             Assert.Equal({3, 3}, relleno(250))
             Assert.Equal({0}, relleno(900))
         End Using
@@ -196,6 +229,19 @@ Public Class ConciliarTests
         Dim mensajes = Ejecutar(ruta, Nothing, "ButtonConciliar")
 
         Assert.Equal(Assert.Throws(Of FormatException)(Function() Double.Parse("cero")).Message, Assert.Single(mensajes))
+        Using libro = Abrir(ruta)
+            Assert.Equal({"Mayor Contable", "Extracto Bancario"}, Hojas(libro))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AFechaThatIsNotADateTakesTheErrorPathAndPairsNothing()
+        Ajustes("0", 1)
+        Dim ruta = NuevoLibro(Mayor, Extracto, Sub(l) l.Worksheet("Mayor Contable").Cell("A2").Value = "pendiente")
+
+        Dim mensajes = Ejecutar(ruta, Nothing, "ButtonConciliar")
+
+        Assert.Equal(Assert.Throws(Of InvalidCastException)(Function() CDate("pendiente")).Message, Assert.Single(mensajes))
         Using libro = Abrir(ruta)
             Assert.Equal({"Mayor Contable", "Extracto Bancario"}, Hojas(libro))
         End Using

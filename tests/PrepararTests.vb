@@ -68,6 +68,25 @@ Public Class PrepararTests
         End Using
     End Sub
 
+    ''' <summary>Limpiar libro without the statement sheet, Eliminar filas vacías over an amount
+    ''' typed as text.</summary>
+    <Theory>
+    <InlineData("ButtonLimpiar")>
+    <InlineData("ButtonEliminarFilas")>
+    Public Sub AFailedCleanStillTurnsExcelBackOn(boton As String)
+        Dim ruta = NuevoLibro(ConciliarTests.Mayor, {},
+            Sub(l)
+                l.Worksheet("Extracto Bancario").Delete()
+                l.Worksheet("Mayor Contable").Cell("G3").Value = "1.234,56"
+            End Sub)
+
+        Assert.ThrowsAny(Of Exception)(Sub() Ejecutar(ruta, "Mayor Contable", boton))
+
+        Dim aplicacion = Conciliar_Banco.Globals.ThisWorkbook.Application
+        Assert.True(aplicacion.ScreenUpdating AndAlso aplicacion.EnableEvents AndAlso aplicacion.DisplayAlerts)
+        Assert.Equal(Microsoft.Office.Interop.Excel.XlCalculation.xlCalculationAutomatic, aplicacion.Calculation)
+    End Sub
+
     <Fact>
     Public Sub ReporteHoldsTheBalancesAndTheRowsLeftOver()
         Ajustes("0.50", 1, 2, 9)
