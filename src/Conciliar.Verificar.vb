@@ -17,7 +17,7 @@ Partial Module Conciliar
             With CType(Globals.ThisWorkbook.Worksheets("Conciliados").Cells, Excel.Range)
                 ' This is the same "Conciliados" sheet whose cells the With block reads. It is
                 ' used only to build the two-cell M:N ranges that get coloured.
-                Dim hojaVerificar As Excel.Worksheet = CType(Globals.ThisWorkbook.Worksheets("Conciliados"), Excel.Worksheet)
+                Dim hojaVerificar As Excel.Worksheet = Globals.ThisWorkbook.Worksheets("Conciliados")
                 Globals.ThisWorkbook.Worksheets("Conciliados").Activate()
                 totalfilas = formula.Max(Globals.ThisWorkbook.Worksheets("Conciliados").Range("A" & Globals.ThisWorkbook.Application.Rows.Count).End(Excel.XlDirection.xlUp).Row,
                     Globals.ThisWorkbook.Worksheets("Conciliados").Range("B" & Globals.ThisWorkbook.Application.Rows.Count).End(Excel.XlDirection.xlUp).Row,
@@ -73,13 +73,13 @@ Partial Module Conciliar
                                         ' 44, 37, 3 and 40 in order. The exact and tolerance
                                         ' passes of one criterion share it, so only the note
                                         ' text tells them apart.
-                                        CType(hojaVerificar, Excel._Worksheet).Range(.Item(i, 13), .Item(i, 14)).Interior.ColorIndex = 43
+                                        hojaVerificar.Range(.Item(i, 13), .Item(i, 14)).Interior.ColorIndex = 43
                                         .Item(j, 13).Value = "CONCILIADO POR IMPORTES, CODIGOS, REFERENCIAS Y FECHAS IGUALES"
                                         .Item(j, 14).Value = ReferenciaCelda1
                                         ' Row j links back to the G cell of row i, so each row
                                         ' of the pair points at the other's amount cell.
                                         .Item(j, 14).Hyperlinks.Add(Anchor:=.Item(j, 14), Address:="", SubAddress:=ReferenciaCelda1, TextToDisplay:=ReferenciaCelda1)
-                                        CType(hojaVerificar, Excel._Worksheet).Range(.Item(j, 13), .Item(j, 14)).Interior.ColorIndex = 43
+                                        hojaVerificar.Range(.Item(j, 13), .Item(j, 14)).Interior.ColorIndex = 43
                                         ' Row i takes at most one partner per pass. After the
                                         ' first fit the scan moves on to the next i.
                                         Exit For
@@ -138,11 +138,11 @@ Partial Module Conciliar
                                         .Item(i, 13).Value = "CONCILIADO POR IMPORTES, CODIGOS, REFERENCIAS Y FECHAS IGUALES, CON TOLERANCIA"
                                         .Item(i, 14).Value = ReferenciaCelda1
                                         .Item(i, 14).Hyperlinks.Add(Anchor:=.Item(i, 14), Address:="", SubAddress:=ReferenciaCelda2, TextToDisplay:=ReferenciaCelda2)
-                                        CType(hojaVerificar, Excel._Worksheet).Range(.Item(i, 13), .Item(i, 14)).Interior.ColorIndex = 43
+                                        hojaVerificar.Range(.Item(i, 13), .Item(i, 14)).Interior.ColorIndex = 43
                                         .Item(j, 13).Value = "CONCILIADO POR IMPORTES, CODIGOS, REFERENCIAS Y FECHAS IGUALES, CON TOLERANCIA"
                                         .Item(j, 14).Value = ReferenciaCelda1
                                         .Item(j, 14).Hyperlinks.Add(Anchor:=.Item(j, 14), Address:="", SubAddress:=ReferenciaCelda1, TextToDisplay:=ReferenciaCelda1)
-                                        CType(hojaVerificar, Excel._Worksheet).Range(.Item(j, 13), .Item(j, 14)).Interior.ColorIndex = 43
+                                        hojaVerificar.Range(.Item(j, 13), .Item(j, 14)).Interior.ColorIndex = 43
                                         ' The first row in the window that fits wins, taken in
                                         ' row order from filaInicio, not the row with the
                                         ' closest amount. With a tolerance of 0.50, a row 4
@@ -176,11 +176,11 @@ Partial Module Conciliar
                                         .Item(i, 13).Value = "CONCILIADO POR IMPORTES, CODIGOS Y REFERENCIAS IGUALES"
                                         .Item(i, 14).Value = ReferenciaCelda1
                                         .Item(i, 14).Hyperlinks.Add(Anchor:=.Item(i, 14), Address:="", SubAddress:=ReferenciaCelda2, TextToDisplay:=ReferenciaCelda2)
-                                        CType(hojaVerificar, Excel._Worksheet).Range(.Item(i, 13), .Item(i, 14)).Interior.ColorIndex = 35
+                                        hojaVerificar.Range(.Item(i, 13), .Item(i, 14)).Interior.ColorIndex = 35
                                         .Item(j, 13).Value = "CONCILIADO POR IMPORTES, CODIGOS Y REFERENCIAS IGUALES"
                                         .Item(j, 14).Value = ReferenciaCelda1
                                         .Item(j, 14).Hyperlinks.Add(Anchor:=.Item(j, 14), Address:="", SubAddress:=ReferenciaCelda1, TextToDisplay:=ReferenciaCelda1)
-                                        CType(hojaVerificar, Excel._Worksheet).Range(.Item(j, 13), .Item(j, 14)).Interior.ColorIndex = 35
+                                        hojaVerificar.Range(.Item(j, 13), .Item(j, 14)).Interior.ColorIndex = 35
                                         Exit For
                                     End If
                                 Else
@@ -214,11 +214,11 @@ Partial Module Conciliar
                                         .Item(i, 13).Value = "CONCILIADO POR IMPORTES, CODIGOS Y REFERENCIAS IGUALES, CON TOLERANCIA"
                                         .Item(i, 14).Value = ReferenciaCelda1
                                         .Item(i, 14).Hyperlinks.Add(Anchor:=.Item(i, 14), Address:="", SubAddress:=ReferenciaCelda2, TextToDisplay:=ReferenciaCelda2)
-                                        CType(hojaVerificar, Excel._Worksheet).Range(.Item(i, 13), .Item(i, 14)).Interior.ColorIndex = 35
+                                        hojaVerificar.Range(.Item(i, 13), .Item(i, 14)).Interior.ColorIndex = 35
                                         .Item(j, 13).Value = "CONCILIADO POR IMPORTES, CODIGOS Y REFERENCIAS IGUALES, CON TOLERANCIA"
                                         .Item(j, 14).Value = ReferenciaCelda1
                                         .Item(j, 14).Hyperlinks.Add(Anchor:=.Item(j, 14), Address:="", SubAddress:=ReferenciaCelda1, TextToDisplay:=ReferenciaCelda1)
-                                        CType(hojaVerificar, Excel._Worksheet).Range(.Item(j, 13), .Item(j, 14)).Interior.ColorIndex = 35
+                                        hojaVerificar.Range(.Item(j, 13), .Item(j, 14)).Interior.ColorIndex = 35
                                         Exit For
                                     End If
                                 Next
@@ -247,11 +247,11 @@ Partial Module Conciliar
                                         .Item(i, 13).Value = "CONCILIADO POR IMPORTES Y REFERENCIAS IGUALES"
                                         .Item(i, 14).Value = ReferenciaCelda1
                                         .Item(i, 14).Hyperlinks.Add(Anchor:=.Item(i, 14), Address:="", SubAddress:=ReferenciaCelda2, TextToDisplay:=ReferenciaCelda2)
-                                        CType(hojaVerificar, Excel._Worksheet).Range(.Item(i, 13), .Item(i, 14)).Interior.ColorIndex = 36
+                                        hojaVerificar.Range(.Item(i, 13), .Item(i, 14)).Interior.ColorIndex = 36
                                         .Item(j, 13).Value = "CONCILIADO POR IMPORTES Y REFERENCIAS IGUALES"
                                         .Item(j, 14).Value = ReferenciaCelda1
                                         .Item(j, 14).Hyperlinks.Add(Anchor:=.Item(j, 14), Address:="", SubAddress:=ReferenciaCelda1, TextToDisplay:=ReferenciaCelda1)
-                                        CType(hojaVerificar, Excel._Worksheet).Range(.Item(j, 13), .Item(j, 14)).Interior.ColorIndex = 36
+                                        hojaVerificar.Range(.Item(j, 13), .Item(j, 14)).Interior.ColorIndex = 36
                                         Exit For
                                     End If
                                 Else
@@ -285,11 +285,11 @@ Partial Module Conciliar
                                         .Item(i, 13).Value = "CONCILIADO POR IMPORTES Y REFERENCIAS IGUALES, CON TOLERANCIA"
                                         .Item(i, 14).Value = ReferenciaCelda1
                                         .Item(i, 14).Hyperlinks.Add(Anchor:=.Item(i, 14), Address:="", SubAddress:=ReferenciaCelda2, TextToDisplay:=ReferenciaCelda2)
-                                        CType(hojaVerificar, Excel._Worksheet).Range(.Item(i, 13), .Item(i, 14)).Interior.ColorIndex = 36
+                                        hojaVerificar.Range(.Item(i, 13), .Item(i, 14)).Interior.ColorIndex = 36
                                         .Item(j, 13).Value = "CONCILIADO POR IMPORTES Y REFERENCIAS IGUALES, CON TOLERANCIA"
                                         .Item(j, 14).Value = ReferenciaCelda1
                                         .Item(j, 14).Hyperlinks.Add(Anchor:=.Item(j, 14), Address:="", SubAddress:=ReferenciaCelda1, TextToDisplay:=ReferenciaCelda1)
-                                        CType(hojaVerificar, Excel._Worksheet).Range(.Item(j, 13), .Item(j, 14)).Interior.ColorIndex = 36
+                                        hojaVerificar.Range(.Item(j, 13), .Item(j, 14)).Interior.ColorIndex = 36
                                         Exit For
                                     End If
                                 Next
@@ -318,11 +318,11 @@ Partial Module Conciliar
                                         .Item(i, 13).Value = "CONCILIADO POR IMPORTES Y CODIGOS IGUALES"
                                         .Item(i, 14).Value = ReferenciaCelda1
                                         .Item(i, 14).Hyperlinks.Add(Anchor:=.Item(i, 14), Address:="", SubAddress:=ReferenciaCelda2, TextToDisplay:=ReferenciaCelda2)
-                                        CType(hojaVerificar, Excel._Worksheet).Range(.Item(i, 13), .Item(i, 14)).Interior.ColorIndex = 44
+                                        hojaVerificar.Range(.Item(i, 13), .Item(i, 14)).Interior.ColorIndex = 44
                                         .Item(j, 13).Value = "CONCILIADO POR IMPORTES Y CODIGOS IGUALES"
                                         .Item(j, 14).Value = ReferenciaCelda1
                                         .Item(j, 14).Hyperlinks.Add(Anchor:=.Item(j, 14), Address:="", SubAddress:=ReferenciaCelda1, TextToDisplay:=ReferenciaCelda1)
-                                        CType(hojaVerificar, Excel._Worksheet).Range(.Item(j, 13), .Item(j, 14)).Interior.ColorIndex = 44
+                                        hojaVerificar.Range(.Item(j, 13), .Item(j, 14)).Interior.ColorIndex = 44
                                         Exit For
                                     End If
                                 Else
@@ -356,11 +356,11 @@ Partial Module Conciliar
                                         .Item(i, 13).Value = "CONCILIADO POR IMPORTES Y CODIGOS IGUALES, CON TOLERANCIA"
                                         .Item(i, 14).Value = ReferenciaCelda1
                                         .Item(i, 14).Hyperlinks.Add(Anchor:=.Item(i, 14), Address:="", SubAddress:=ReferenciaCelda2, TextToDisplay:=ReferenciaCelda2)
-                                        CType(hojaVerificar, Excel._Worksheet).Range(.Item(i, 13), .Item(i, 14)).Interior.ColorIndex = 44
+                                        hojaVerificar.Range(.Item(i, 13), .Item(i, 14)).Interior.ColorIndex = 44
                                         .Item(j, 13).Value = "CONCILIADO POR IMPORTES Y CODIGOS IGUALES, CON TOLERANCIA"
                                         .Item(j, 14).Value = ReferenciaCelda1
                                         .Item(j, 14).Hyperlinks.Add(Anchor:=.Item(j, 14), Address:="", SubAddress:=ReferenciaCelda1, TextToDisplay:=ReferenciaCelda1)
-                                        CType(hojaVerificar, Excel._Worksheet).Range(.Item(j, 13), .Item(j, 14)).Interior.ColorIndex = 44
+                                        hojaVerificar.Range(.Item(j, 13), .Item(j, 14)).Interior.ColorIndex = 44
                                         Exit For
                                     End If
                                 Next
@@ -388,11 +388,11 @@ Partial Module Conciliar
                                         .Item(i, 13).Value = "CONCILIADO POR IMPORTES Y FECHAS IGUALES"
                                         .Item(i, 14).Value = ReferenciaCelda1
                                         .Item(i, 14).Hyperlinks.Add(Anchor:=.Item(i, 14), Address:="", SubAddress:=ReferenciaCelda2, TextToDisplay:=ReferenciaCelda2)
-                                        CType(hojaVerificar, Excel._Worksheet).Range(.Item(i, 13), .Item(i, 14)).Interior.ColorIndex = 37
+                                        hojaVerificar.Range(.Item(i, 13), .Item(i, 14)).Interior.ColorIndex = 37
                                         .Item(j, 13).Value = "CONCILIADO POR IMPORTES Y FECHAS IGUALES"
                                         .Item(j, 14).Value = ReferenciaCelda1
                                         .Item(j, 14).Hyperlinks.Add(Anchor:=.Item(j, 14), Address:="", SubAddress:=ReferenciaCelda1, TextToDisplay:=ReferenciaCelda1)
-                                        CType(hojaVerificar, Excel._Worksheet).Range(.Item(j, 13), .Item(j, 14)).Interior.ColorIndex = 37
+                                        hojaVerificar.Range(.Item(j, 13), .Item(j, 14)).Interior.ColorIndex = 37
                                         Exit For
                                     End If
                                 Else
@@ -426,11 +426,11 @@ Partial Module Conciliar
                                         .Item(i, 13).Value = "CONCILIADO POR IMPORTES Y FECHAS IGUALES, CON TOLERANCIA"
                                         .Item(i, 14).Value = ReferenciaCelda1
                                         .Item(i, 14).Hyperlinks.Add(Anchor:=.Item(i, 14), Address:="", SubAddress:=ReferenciaCelda2, TextToDisplay:=ReferenciaCelda2)
-                                        CType(hojaVerificar, Excel._Worksheet).Range(.Item(i, 13), .Item(i, 14)).Interior.ColorIndex = 37
+                                        hojaVerificar.Range(.Item(i, 13), .Item(i, 14)).Interior.ColorIndex = 37
                                         .Item(j, 13).Value = "CONCILIADO POR IMPORTES Y FECHAS IGUALES, CON TOLERANCIA"
                                         .Item(j, 14).Value = ReferenciaCelda1
                                         .Item(j, 14).Hyperlinks.Add(Anchor:=.Item(j, 14), Address:="", SubAddress:=ReferenciaCelda1, TextToDisplay:=ReferenciaCelda1)
-                                        CType(hojaVerificar, Excel._Worksheet).Range(.Item(j, 13), .Item(j, 14)).Interior.ColorIndex = 37
+                                        hojaVerificar.Range(.Item(j, 13), .Item(j, 14)).Interior.ColorIndex = 37
                                         Exit For
                                     End If
                                 Next
@@ -458,11 +458,11 @@ Partial Module Conciliar
                                         .Item(i, 13).Value = "CONCILIADO POR IMPORTES IGUALES"
                                         .Item(i, 14).Value = ReferenciaCelda1
                                         .Item(i, 14).Hyperlinks.Add(Anchor:=.Item(i, 14), Address:="", SubAddress:=ReferenciaCelda2, TextToDisplay:=ReferenciaCelda2)
-                                        CType(hojaVerificar, Excel._Worksheet).Range(.Item(i, 13), .Item(i, 14)).Interior.ColorIndex = 3
+                                        hojaVerificar.Range(.Item(i, 13), .Item(i, 14)).Interior.ColorIndex = 3
                                         .Item(j, 13).Value = "CONCILIADO POR IMPORTES IGUALES"
                                         .Item(j, 14).Value = ReferenciaCelda1
                                         .Item(j, 14).Hyperlinks.Add(Anchor:=.Item(j, 14), Address:="", SubAddress:=ReferenciaCelda1, TextToDisplay:=ReferenciaCelda1)
-                                        CType(hojaVerificar, Excel._Worksheet).Range(.Item(j, 13), .Item(j, 14)).Interior.ColorIndex = 3
+                                        hojaVerificar.Range(.Item(j, 13), .Item(j, 14)).Interior.ColorIndex = 3
                                         Exit For
                                     End If
                                 Else
@@ -496,11 +496,11 @@ Partial Module Conciliar
                                         .Item(i, 13).Value = "CONCILIADO POR IMPORTES IGUALES, CON TOLERANCIA"
                                         .Item(i, 14).Value = ReferenciaCelda1
                                         .Item(i, 14).Hyperlinks.Add(Anchor:=.Item(i, 14), Address:="", SubAddress:=ReferenciaCelda2, TextToDisplay:=ReferenciaCelda2)
-                                        CType(hojaVerificar, Excel._Worksheet).Range(.Item(i, 13), .Item(i, 14)).Interior.ColorIndex = 3
+                                        hojaVerificar.Range(.Item(i, 13), .Item(i, 14)).Interior.ColorIndex = 3
                                         .Item(j, 13).Value = "CONCILIADO POR IMPORTES IGUALES, CON TOLERANCIA"
                                         .Item(j, 14).Value = ReferenciaCelda1
                                         .Item(j, 14).Hyperlinks.Add(Anchor:=.Item(j, 14), Address:="", SubAddress:=ReferenciaCelda1, TextToDisplay:=ReferenciaCelda1)
-                                        CType(hojaVerificar, Excel._Worksheet).Range(.Item(j, 13), .Item(j, 14)).Interior.ColorIndex = 3
+                                        hojaVerificar.Range(.Item(j, 13), .Item(j, 14)).Interior.ColorIndex = 3
                                         Exit For
                                     End If
                                 Next
@@ -527,11 +527,11 @@ Partial Module Conciliar
                                         .Item(i, 13).Value = "CONCILIADO POR IMPORTES, FECHAS Y REFERENCIAS IGUALES"
                                         .Item(i, 14).Value = ReferenciaCelda1
                                         .Item(i, 14).Hyperlinks.Add(Anchor:=.Item(i, 14), Address:="", SubAddress:=ReferenciaCelda2, TextToDisplay:=ReferenciaCelda2)
-                                        CType(hojaVerificar, Excel._Worksheet).Range(.Item(i, 13), .Item(i, 14)).Interior.ColorIndex = 40
+                                        hojaVerificar.Range(.Item(i, 13), .Item(i, 14)).Interior.ColorIndex = 40
                                         .Item(j, 13).Value = "CONCILIADO POR IMPORTES, FECHAS Y REFERENCIAS IGUALES"
                                         .Item(j, 14).Value = ReferenciaCelda1
                                         .Item(j, 14).Hyperlinks.Add(Anchor:=.Item(j, 14), Address:="", SubAddress:=ReferenciaCelda1, TextToDisplay:=ReferenciaCelda1)
-                                        CType(hojaVerificar, Excel._Worksheet).Range(.Item(j, 13), .Item(j, 14)).Interior.ColorIndex = 40
+                                        hojaVerificar.Range(.Item(j, 13), .Item(j, 14)).Interior.ColorIndex = 40
                                         Exit For
                                     End If
                                 Else
@@ -558,11 +558,11 @@ Partial Module Conciliar
                                         .Item(i, 13).Value = "CONCILIADO POR IMPORTES, FECHAS Y CODIGOS IGUALES"
                                         .Item(i, 14).Value = ReferenciaCelda1
                                         .Item(i, 14).Hyperlinks.Add(Anchor:=.Item(i, 14), Address:="", SubAddress:=ReferenciaCelda2, TextToDisplay:=ReferenciaCelda2)
-                                        CType(hojaVerificar, Excel._Worksheet).Range(.Item(i, 13), .Item(i, 14)).Interior.ColorIndex = 40
+                                        hojaVerificar.Range(.Item(i, 13), .Item(i, 14)).Interior.ColorIndex = 40
                                         .Item(j, 13).Value = "CONCILIADO POR IMPORTES, FECHAS Y CODIGOS IGUALES"
                                         .Item(j, 14).Value = ReferenciaCelda1
                                         .Item(j, 14).Hyperlinks.Add(Anchor:=.Item(j, 14), Address:="", SubAddress:=ReferenciaCelda1, TextToDisplay:=ReferenciaCelda1)
-                                        CType(hojaVerificar, Excel._Worksheet).Range(.Item(j, 13), .Item(j, 14)).Interior.ColorIndex = 40
+                                        hojaVerificar.Range(.Item(j, 13), .Item(j, 14)).Interior.ColorIndex = 40
                                         Exit For
                                     End If
                                 Else
@@ -596,11 +596,11 @@ Partial Module Conciliar
                                         .Item(i, 13).Value = "CONCILIADO POR IMPORTES, FECHAS Y REFERENCIAS IGUALES, CON TOLERANCIA"
                                         .Item(i, 14).Value = ReferenciaCelda1
                                         .Item(i, 14).Hyperlinks.Add(Anchor:=.Item(i, 14), Address:="", SubAddress:=ReferenciaCelda2, TextToDisplay:=ReferenciaCelda2)
-                                        CType(hojaVerificar, Excel._Worksheet).Range(.Item(i, 13), .Item(i, 14)).Interior.ColorIndex = 40
+                                        hojaVerificar.Range(.Item(i, 13), .Item(i, 14)).Interior.ColorIndex = 40
                                         .Item(j, 13).Value = "CONCILIADO POR IMPORTES, FECHAS Y REFERENCIAS IGUALES, CON TOLERANCIA"
                                         .Item(j, 14).Value = ReferenciaCelda1
                                         .Item(j, 14).Hyperlinks.Add(Anchor:=.Item(j, 14), Address:="", SubAddress:=ReferenciaCelda1, TextToDisplay:=ReferenciaCelda1)
-                                        CType(hojaVerificar, Excel._Worksheet).Range(.Item(j, 13), .Item(j, 14)).Interior.ColorIndex = 40
+                                        hojaVerificar.Range(.Item(j, 13), .Item(j, 14)).Interior.ColorIndex = 40
                                         Exit For
                                     End If
                                 Next
@@ -625,11 +625,11 @@ Partial Module Conciliar
                                         .Item(i, 13).Value = "CONCILIADO POR IMPORTES, FECHAS Y CODIGOS IGUALES, CON TOLERANCIA"
                                         .Item(i, 14).Value = ReferenciaCelda1
                                         .Item(i, 14).Hyperlinks.Add(Anchor:=.Item(i, 14), Address:="", SubAddress:=ReferenciaCelda2, TextToDisplay:=ReferenciaCelda2)
-                                        CType(hojaVerificar, Excel._Worksheet).Range(.Item(i, 13), .Item(i, 14)).Interior.ColorIndex = 40
+                                        hojaVerificar.Range(.Item(i, 13), .Item(i, 14)).Interior.ColorIndex = 40
                                         .Item(j, 13).Value = "CONCILIADO POR IMPORTES, FECHAS Y CODIGOS IGUALES, CON TOLERANCIA"
                                         .Item(j, 14).Value = ReferenciaCelda1
                                         .Item(j, 14).Hyperlinks.Add(Anchor:=.Item(j, 14), Address:="", SubAddress:=ReferenciaCelda1, TextToDisplay:=ReferenciaCelda1)
-                                        CType(hojaVerificar, Excel._Worksheet).Range(.Item(j, 13), .Item(j, 14)).Interior.ColorIndex = 40
+                                        hojaVerificar.Range(.Item(j, 13), .Item(j, 14)).Interior.ColorIndex = 40
                                         Exit For
                                     End If
                                 Next

@@ -13,11 +13,11 @@ Namespace Microsoft.Office.Interop.Excel
 
     ''' <summary>A block of cells of one sheet, from row R1 and column C1 to row R2 and column C2.</summary>
     Public Class Range
-        Friend ReadOnly Owner As _Worksheet
+        Friend ReadOnly Owner As Worksheet
         Friend ReadOnly R1, C1, R2, C2 As Integer
         Private ReadOnly kind As RangeKind
 
-        Friend Sub New(owner As _Worksheet, r1 As Integer, c1 As Integer, r2 As Integer, c2 As Integer, Optional kind As RangeKind = RangeKind.Cells)
+        Friend Sub New(owner As Worksheet, r1 As Integer, c1 As Integer, r2 As Integer, c2 As Integer, Optional kind As RangeKind = RangeKind.Cells)
             Me.Owner = owner
             Me.R1 = r1 : Me.C1 = c1 : Me.R2 = r2 : Me.C2 = c2
             Me.kind = kind

@@ -6,7 +6,7 @@ Imports ClosedXML.Excel
 Namespace Microsoft.Office.Interop.Excel
 
     ''' <summary>One worksheet of the workbook.</summary>
-    Public Class _Worksheet
+    Public Class Worksheet
         Friend ReadOnly App As Application
         Friend ReadOnly Sheet As IXLWorksheet
         Friend Selection As Range
@@ -32,7 +32,7 @@ Namespace Microsoft.Office.Interop.Excel
         End Property
 
         Public Sub Activate()
-            App.Active = CType(Me, Worksheet)
+            App.Active = Me
         End Sub
 
         Public Sub [Select]()
@@ -49,7 +49,7 @@ Namespace Microsoft.Office.Interop.Excel
 
         ''' <summary>Copies the sheet before or after another one, as "Name (2)", and activates the copy.</summary>
         Public Sub Copy(Optional Before As Object = Nothing, Optional After As Object = Nothing)
-            Dim posicion = If(After IsNot Nothing, CType(After, _Worksheet).Sheet.Position + 1, CType(Before, _Worksheet).Sheet.Position)
+            Dim posicion = If(After IsNot Nothing, CType(After, Worksheet).Sheet.Position + 1, CType(Before, Worksheet).Sheet.Position)
             Dim numero = 2
             While App.Book.Worksheets.Contains(Name & " (" & numero & ")")
                 numero += 1
@@ -153,20 +153,12 @@ Namespace Microsoft.Office.Interop.Excel
         End Function
     End Class
 
-    Public Class Worksheet
-        Inherits _Worksheet
-
-        Friend Sub New(app As Application, sheet As IXLWorksheet)
-            MyBase.New(app, sheet)
-        End Sub
-    End Class
-
     ''' <summary>The sheet's sort: fields kept until cleared, applied to the rows under the header.</summary>
     Public Class Sort
-        Private ReadOnly hoja As _Worksheet
+        Private ReadOnly hoja As Worksheet
         Private zona As Range
 
-        Friend Sub New(hoja As _Worksheet)
+        Friend Sub New(hoja As Worksheet)
             Me.hoja = hoja
         End Sub
 
