@@ -7,7 +7,7 @@ Partial Module Conciliar
         ' both True.
         Do While seguir = True And parametro8 = True
             Globals.ThisWorkbook.Activate()
-            Dim hoja1 As Excel.Range = Globals.ThisWorkbook.Worksheets("Conciliados").Cells
+            Dim celdas As Excel.Range = Globals.ThisWorkbook.Worksheets("Conciliados").Cells
             Dim hoja As Excel.Worksheet = Globals.ThisWorkbook.Worksheets("Conciliados")
             Globals.ThisWorkbook.Worksheets("Conciliados").Activate()
             Globals.ThisWorkbook.Worksheets("Conciliados").Range("O1").Value = "REPETIDOS"
@@ -26,9 +26,9 @@ Partial Module Conciliar
             For i = 2 To totalfilas
                 ' Counts rows from 2 to totalfilas with the same D and E values and an empty M. A
                 ' row with an empty M counts itself, so a value above 1 marks a repeat.
-                hoja1(i, 15).Value = formula.CountIfs(hoja.Range(hoja1(2, 4), hoja1(totalfilas, 4)), hoja1(i, 4).Value,
-                                        hoja.Range(hoja1(2, 5), hoja1(totalfilas, 5)), hoja1(i, 5).Value,
-                                        hoja.Range(hoja1(2, 13), hoja1(totalfilas, 13)), "")
+                celdas(i, 15).Value = formula.CountIfs(hoja.Range(celdas(2, 4), celdas(totalfilas, 4)), celdas(i, 4).Value,
+                                        hoja.Range(celdas(2, 5), celdas(totalfilas, 5)), celdas(i, 5).Value,
+                                        hoja.Range(celdas(2, 13), celdas(totalfilas, 13)), "")
             Next
             Exit Do
         Loop
@@ -37,7 +37,6 @@ Partial Module Conciliar
     Sub OrdenarSumandos()
         Do While seguir = True And parametro8 = True
             Globals.ThisWorkbook.Activate()
-            Dim hoja1 As Excel.Range = Globals.ThisWorkbook.Worksheets("Conciliados").Cells
             Dim hoja As Excel.Worksheet = Globals.ThisWorkbook.Worksheets("Conciliados")
             Globals.ThisWorkbook.Worksheets("Conciliados").Activate()
             hoja.Columns("A:O").Select()

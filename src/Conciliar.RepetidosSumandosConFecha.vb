@@ -5,9 +5,8 @@ Partial Module Conciliar
         ' Exit While makes this run at most once, only when both flags are True.
         While seguir = True And parametro9 = True
             Globals.ThisWorkbook.Activate()
-            Dim Origen As Excel.Range = Globals.ThisWorkbook.Worksheets("Conciliados").Cells
-            Dim wsd 'El libro
-            wsd = Globals.ThisWorkbook.Worksheets("Conciliados")
+            Dim celdas As Excel.Range = Globals.ThisWorkbook.Worksheets("Conciliados").Cells
+            Dim hoja As Excel.Worksheet = Globals.ThisWorkbook.Worksheets("Conciliados")
             Globals.ThisWorkbook.Worksheets("Conciliados").Activate()
             Globals.ThisWorkbook.Worksheets("Conciliados").Range("O1").Value = "REPETIDOS"
             ' Takes the deepest last-filled row over columns A to I, so a row is still counted
@@ -26,7 +25,7 @@ Partial Module Conciliar
                 ' Counts rows 2 to totalfilas whose D, E and A equal this row's and whose M is
                 ' empty. An unmatched row counts itself, so a unique one gets 1. Of three such
                 ' rows, one marked in M, all three get 2.
-                Origen(i, 15).value = formula.CountIfs(wsd.range(Origen(2, 4), Origen(totalfilas, 4)), Origen(i, 4).Value, wsd.range(Origen(2, 5), Origen(totalfilas, 5)), Origen(i, 5).Value, wsd.range(Origen(2, 1), Origen(totalfilas, 1)), Origen(i, 1).Value, wsd.range(Origen(2, 13), Origen(totalfilas, 13)), "")
+                celdas(i, 15).value = formula.CountIfs(hoja.Range(celdas(2, 4), celdas(totalfilas, 4)), celdas(i, 4).Value, hoja.Range(celdas(2, 5), celdas(totalfilas, 5)), celdas(i, 5).Value, hoja.Range(celdas(2, 1), celdas(totalfilas, 1)), celdas(i, 1).Value, hoja.Range(celdas(2, 13), celdas(totalfilas, 13)), "")
             Next
             Exit While
         End While
@@ -37,9 +36,6 @@ Partial Module Conciliar
 
         While seguir = True And parametro9 = True
             Globals.ThisWorkbook.Activate()
-            Dim Origen As Excel.Range = Globals.ThisWorkbook.Worksheets("Conciliados").Cells
-            Dim wsd 'El libro
-            wsd = Globals.ThisWorkbook.Worksheets("Conciliados")
             Globals.ThisWorkbook.Worksheets("Conciliados").Activate()
             'Ordeno todo por ID y Moneda
             Globals.ThisWorkbook.Worksheets("Conciliados").Columns("A:O").Select

@@ -12,7 +12,7 @@ Partial Module Conciliar
         ' that skips everything unless both flags are set.
         While seguir And parametro8
             Globals.ThisWorkbook.Activate()
-            Dim ThisSheet As Excel.Range = Globals.ThisWorkbook.Worksheets("Conciliados").Cells
+            Dim celdas As Excel.Range = Globals.ThisWorkbook.Worksheets("Conciliados").Cells
             Dim ws As Excel.Worksheet = Globals.ThisWorkbook.Worksheets("Conciliados")
             Globals.ThisWorkbook.Worksheets("Conciliados").Activate()
 
@@ -27,25 +27,25 @@ Partial Module Conciliar
             For i = InicioSumandos To totalfilas
                 ' Column O holds the group size on the group's first row. The group must occupy
                 ' that many contiguous rows from here. An empty or 1 value skips the row.
-                ValorRepetido = ThisSheet(i, 15).value
+                ValorRepetido = celdas(i, 15).value
                 If ValorRepetido >= 2 Then
                     ' Both branches end in Exit For, so each group is evaluated once. j is never
                     ' read.
                     For j = i To i + ValorRepetido - 1
                         ' This pass compares statement amounts in column G against ledger amounts
                         ' in column H. Rows are split by the label in column I.
-                        sumadebitosextracto = formula.SumIf(ws.Range(ThisSheet(i, 9), ThisSheet(i + ValorRepetido - 1, 9)), "EXTRACTO", ws.Range(ThisSheet(i, 7), ThisSheet(i + ValorRepetido - 1, 7)))
-                        sumadebitosnegativo = formula.SumIf(ws.Range(ThisSheet(i, 9), ThisSheet(i + ValorRepetido - 1, 9)), "MAYOR", ws.Range(ThisSheet(i, 8), ThisSheet(i + ValorRepetido - 1, 8)))
+                        sumadebitosextracto = formula.SumIf(ws.Range(celdas(i, 9), celdas(i + ValorRepetido - 1, 9)), "EXTRACTO", ws.Range(celdas(i, 7), celdas(i + ValorRepetido - 1, 7)))
+                        sumadebitosnegativo = formula.SumIf(ws.Range(celdas(i, 9), celdas(i + ValorRepetido - 1, 9)), "MAYOR", ws.Range(celdas(i, 8), celdas(i + ValorRepetido - 1, 8)))
 
                         ' Rounding to 2 decimals makes floating-point leftovers below half a cent
                         ' count as a match. Both sums must be positive, so a group with entries on
                         ' only one side cannot match as 0 = 0.
                         If Math.Round(Math.Abs(sumadebitosextracto - sumadebitosnegativo), 2) = 0 And (sumadebitosextracto > 0 And sumadebitosnegativo > 0) Then
 
-                            ws.Range(ThisSheet(i, 13), ThisSheet(i + ValorRepetido - 1, 13)).Value = ("PARCIAL POR REFERENCIAS Y CODIGOS IGUALES")
+                            ws.Range(celdas(i, 13), celdas(i + ValorRepetido - 1, 13)).Value = ("PARCIAL POR REFERENCIAS Y CODIGOS IGUALES")
                             ' ColorIndex accepts 1 to 56. The colour is random, so neighbouring
                             ' groups can get the same one.
-                            ws.Range(ThisSheet(i, 13), ThisSheet(i + ValorRepetido - 1, 13)).Interior.ColorIndex = formula.RandBetween(1, 56)
+                            ws.Range(celdas(i, 13), celdas(i + ValorRepetido - 1, 13)).Interior.ColorIndex = formula.RandBetween(1, 56)
                             ' Together with Next this moves to the row after the group. For
                             ' example, i = 10 and size 3 cover rows 10 to 12, and the next i is
                             ' 13.
@@ -62,17 +62,17 @@ Partial Module Conciliar
             ' The second pass swaps the columns: statement amounts in H against ledger amounts in
             ' G.
             For i = InicioSumandos To totalfilas
-                ValorRepetido = ThisSheet(i, 15).value
+                ValorRepetido = celdas(i, 15).value
 
                 If ValorRepetido >= 2 Then
                     For j = i To i + ValorRepetido - 1
-                        sumadebitosextracto = formula.SumIf(ws.Range(ThisSheet(i, 9), ThisSheet(i + ValorRepetido - 1, 9)), "EXTRACTO", ws.Range(ThisSheet(i, 8), ThisSheet(i + ValorRepetido - 1, 8)))
-                        sumadebitosnegativo = formula.SumIf(ws.Range(ThisSheet(i, 9), ThisSheet(i + ValorRepetido - 1, 9)), "MAYOR", ws.Range(ThisSheet(i, 7), ThisSheet(i + ValorRepetido - 1, 7)))
+                        sumadebitosextracto = formula.SumIf(ws.Range(celdas(i, 9), celdas(i + ValorRepetido - 1, 9)), "EXTRACTO", ws.Range(celdas(i, 8), celdas(i + ValorRepetido - 1, 8)))
+                        sumadebitosnegativo = formula.SumIf(ws.Range(celdas(i, 9), celdas(i + ValorRepetido - 1, 9)), "MAYOR", ws.Range(celdas(i, 7), celdas(i + ValorRepetido - 1, 7)))
 
                         If Math.Round(Math.Abs(sumadebitosextracto - sumadebitosnegativo), 2) = 0 And (sumadebitosextracto > 0 And sumadebitosnegativo > 0) Then
 
-                            ws.Range(ThisSheet(i, 13), ThisSheet(i + ValorRepetido - 1, 13)).Value = ("PARCIAL POR REFERENCIAS Y CODIGOS IGUALES")
-                            ws.Range(ThisSheet(i, 13), ThisSheet(i + ValorRepetido - 1, 13)).Interior.ColorIndex = formula.RandBetween(1, 56)
+                            ws.Range(celdas(i, 13), celdas(i + ValorRepetido - 1, 13)).Value = ("PARCIAL POR REFERENCIAS Y CODIGOS IGUALES")
+                            ws.Range(celdas(i, 13), celdas(i + ValorRepetido - 1, 13)).Interior.ColorIndex = formula.RandBetween(1, 56)
                             i = i + ValorRepetido - 1
                             Exit For
                         Else
@@ -93,11 +93,11 @@ Partial Module Conciliar
                 totalfilas = Globals.ThisWorkbook.Worksheets("Conciliados").Range("G" & Globals.ThisWorkbook.Application.Rows.Count).End(Excel.XlDirection.xlUp).Row
 
                 For i = InicioSumandos To totalfilas
-                    ValorRepetido = ThisSheet(i, 15).value
-                    If ValorRepetido >= 2 And ThisSheet(i, 13).value = vbNullString Then
+                    ValorRepetido = celdas(i, 15).value
+                    If ValorRepetido >= 2 And celdas(i, 13).value = vbNullString Then
                         For j = i To i + ValorRepetido - 1
-                            sumadebitosextracto = formula.SumIf(ws.Range(ThisSheet(i, 9), ThisSheet(i + ValorRepetido - 1, 9)), "EXTRACTO", ws.Range(ThisSheet(i, 7), ThisSheet(i + ValorRepetido - 1, 7)))
-                            sumadebitosnegativo = formula.SumIf(ws.Range(ThisSheet(i, 9), ThisSheet(i + ValorRepetido - 1, 9)), "MAYOR", ws.Range(ThisSheet(i, 8), ThisSheet(i + ValorRepetido - 1, 8)))
+                            sumadebitosextracto = formula.SumIf(ws.Range(celdas(i, 9), celdas(i + ValorRepetido - 1, 9)), "EXTRACTO", ws.Range(celdas(i, 7), celdas(i + ValorRepetido - 1, 7)))
+                            sumadebitosnegativo = formula.SumIf(ws.Range(celdas(i, 9), celdas(i + ValorRepetido - 1, 9)), "MAYOR", ws.Range(celdas(i, 8), celdas(i + ValorRepetido - 1, 8)))
 
                             ' Each side must exceed the tolerance itself, so tiny groups do not
                             ' match trivially. With a tolerance of 5, 100.00 against 97.50
@@ -105,8 +105,8 @@ Partial Module Conciliar
                             If sumadebitosextracto > ValorTolerancia And sumadebitosnegativo > ValorTolerancia Then
                                 If Math.Round(Math.Abs(sumadebitosextracto - sumadebitosnegativo), 2) <= ValorTolerancia And (sumadebitosextracto > 0 And sumadebitosnegativo > 0) Then
 
-                                    ws.Range(ThisSheet(i, 13), ThisSheet(i + ValorRepetido - 1, 13)).Value = ("PARCIAL POR REFERENCIAS Y CODIGOS IGUALES, CON TOLERANCIA")
-                                    ws.Range(ThisSheet(i, 13), ThisSheet(i + ValorRepetido - 1, 13)).Interior.ColorIndex = formula.RandBetween(1, 56)
+                                    ws.Range(celdas(i, 13), celdas(i + ValorRepetido - 1, 13)).Value = ("PARCIAL POR REFERENCIAS Y CODIGOS IGUALES, CON TOLERANCIA")
+                                    ws.Range(celdas(i, 13), celdas(i + ValorRepetido - 1, 13)).Interior.ColorIndex = formula.RandBetween(1, 56)
                                     i = i + ValorRepetido - 1
                                     Exit For
                                 Else
@@ -123,18 +123,18 @@ Partial Module Conciliar
                 Next
 
                 For i = InicioSumandos To totalfilas
-                    ValorRepetido = ThisSheet(i, 15).value
+                    ValorRepetido = celdas(i, 15).value
 
-                    If ValorRepetido >= 2 And ThisSheet(i, 13).value = vbNullString Then
+                    If ValorRepetido >= 2 And celdas(i, 13).value = vbNullString Then
                         For j = i To i + ValorRepetido - 1
-                            sumadebitosextracto = formula.SumIf(ws.Range(ThisSheet(i, 9), ThisSheet(i + ValorRepetido - 1, 9)), "EXTRACTO", ws.Range(ThisSheet(i, 8), ThisSheet(i + ValorRepetido - 1, 8)))
-                            sumadebitosnegativo = formula.SumIf(ws.Range(ThisSheet(i, 9), ThisSheet(i + ValorRepetido - 1, 9)), "MAYOR", ws.Range(ThisSheet(i, 7), ThisSheet(i + ValorRepetido - 1, 7)))
+                            sumadebitosextracto = formula.SumIf(ws.Range(celdas(i, 9), celdas(i + ValorRepetido - 1, 9)), "EXTRACTO", ws.Range(celdas(i, 8), celdas(i + ValorRepetido - 1, 8)))
+                            sumadebitosnegativo = formula.SumIf(ws.Range(celdas(i, 9), celdas(i + ValorRepetido - 1, 9)), "MAYOR", ws.Range(celdas(i, 7), celdas(i + ValorRepetido - 1, 7)))
 
                             If sumadebitosextracto > ValorTolerancia And sumadebitosnegativo > ValorTolerancia Then
                                 If Math.Round(Math.Abs(sumadebitosextracto - sumadebitosnegativo), 2) <= ValorTolerancia And (sumadebitosextracto > 0 And sumadebitosnegativo > 0) Then
 
-                                    ws.Range(ThisSheet(i, 13), ThisSheet(i + ValorRepetido - 1, 13)).Value = ("PARCIAL POR REFERENCIAS Y CODIGOS IGUALES, CON TOLERANCIA")
-                                    ws.Range(ThisSheet(i, 13), ThisSheet(i + ValorRepetido - 1, 13)).Interior.ColorIndex = formula.RandBetween(1, 56)
+                                    ws.Range(celdas(i, 13), celdas(i + ValorRepetido - 1, 13)).Value = ("PARCIAL POR REFERENCIAS Y CODIGOS IGUALES, CON TOLERANCIA")
+                                    ws.Range(celdas(i, 13), celdas(i + ValorRepetido - 1, 13)).Interior.ColorIndex = formula.RandBetween(1, 56)
                                     i = i + ValorRepetido - 1
                                     Exit For
                                 Else

@@ -17,9 +17,9 @@ Partial Module Conciliar
             End If
             Globals.ThisWorkbook.Activate()
 
-            ' Indexing this range as row(r, c) gives the cell at sheet row r, column c. Column 7
+            ' Indexing this range as celdas(r, c) gives the cell at sheet row r, column c. Column 7
             ' is G, 8 is H, 9 is I, 13 is M and 15 is O.
-            Dim row As Excel.Range = Globals.ThisWorkbook.Worksheets("Conciliados").Cells
+            Dim celdas As Excel.Range = Globals.ThisWorkbook.Worksheets("Conciliados").Cells
             Hoja2 = Globals.ThisWorkbook.Worksheets("Conciliados")
 
             Globals.ThisWorkbook.Worksheets("Conciliados").Activate()
@@ -37,23 +37,23 @@ Partial Module Conciliar
                 ' Column O on a group's first row holds the number of rows in that group. A group
                 ' must occupy that many consecutive rows. A value below 2 means the row is not a
                 ' group start, and it is passed over.
-                ValorRepetido = row(i, 15).Value
+                ValorRepetido = celdas(i, 15).Value
                 If ValorRepetido >= 2 Then
                     ' The inner loop always exits on its first pass, so it runs once per group and
                     ' j is never read.
                     For j = i To i + ValorRepetido - 1
                         ' EXTRACTO rows add column G and MAYOR rows add column H. This pass
                         ' matches those two columns against each other.
-                        saldo = formula.SumIf(Hoja2.Range(row(i, 9), row(i + ValorRepetido - 1, 9)), "EXTRACTO", Hoja2.Range(row(i, 7), row(i + ValorRepetido - 1, 7)))
-                        saldoMayor = formula.SumIf(Hoja2.Range(row(i, 9), row(i + ValorRepetido - 1, 9)), "MAYOR", Hoja2.Range(row(i, 8), row(i + ValorRepetido - 1, 8)))
+                        saldo = formula.SumIf(Hoja2.Range(celdas(i, 9), celdas(i + ValorRepetido - 1, 9)), "EXTRACTO", Hoja2.Range(celdas(i, 7), celdas(i + ValorRepetido - 1, 7)))
+                        saldoMayor = formula.SumIf(Hoja2.Range(celdas(i, 9), celdas(i + ValorRepetido - 1, 9)), "MAYOR", Hoja2.Range(celdas(i, 8), celdas(i + ValorRepetido - 1, 8)))
                         ' Rounding to cents absorbs floating-point residue. For example, 0.1 + 0.2
                         ' - 0.3 is about 5.5E-17, which rounds to 0. Both sums must be positive,
                         ' so a group with no EXTRACTO or no MAYOR rows never matches.
                         If Math.Round(Math.Abs(saldo - saldoMayor), 2) = 0 And saldo > 0 And saldoMayor > 0 Then
-                            Hoja2.Range(row(i, 13), row(i + ValorRepetido - 1, 13)).Value = "PARCIAL POR REFERENCIAS, CODIGOS Y FECHAS IGUALES"
+                            Hoja2.Range(celdas(i, 13), celdas(i + ValorRepetido - 1, 13)).Value = "PARCIAL POR REFERENCIAS, CODIGOS Y FECHAS IGUALES"
                             ' Each group gets a random palette index from 1 to 56. Two groups can
                             ' end up with the same colour.
-                            Hoja2.Range(row(i, 13), row(i + ValorRepetido - 1, 13)).Interior.ColorIndex = formula.RandBetween(1, 56)
+                            Hoja2.Range(celdas(i, 13), celdas(i + ValorRepetido - 1, 13)).Interior.ColorIndex = formula.RandBetween(1, 56)
                             ' This jumps to the group's last row, so Next moves on to the row
                             ' after the group.
                             i = i + ValorRepetido - 1
@@ -69,16 +69,16 @@ Partial Module Conciliar
             ' The first pass may have labelled a group below unlabelled ones, so this pass starts where
             ' it did and passes over the groups that already have a label in M.
             For i = NFilas To totalfilas
-                ValorRepetido = row(i, 15).Value
-                If ValorRepetido >= 2 And row(i, 13).Value = vbNullString Then
+                ValorRepetido = celdas(i, 15).Value
+                If ValorRepetido >= 2 And celdas(i, 13).Value = vbNullString Then
                     For j = i To i + ValorRepetido - 1
                         ' This pass crosses the columns the other way: EXTRACTO uses column H and
                         ' MAYOR uses column G.
-                        abono = formula.SumIf(Hoja2.Range(row(i, 9), row(i + ValorRepetido - 1, 9)), "EXTRACTO", Hoja2.Range(row(i, 8), row(i + ValorRepetido - 1, 8)))
-                        saldoMayor = formula.SumIf(Hoja2.Range(row(i, 9), row(i + ValorRepetido - 1, 9)), "MAYOR", Hoja2.Range(row(i, 7), row(i + ValorRepetido - 1, 7)))
+                        abono = formula.SumIf(Hoja2.Range(celdas(i, 9), celdas(i + ValorRepetido - 1, 9)), "EXTRACTO", Hoja2.Range(celdas(i, 8), celdas(i + ValorRepetido - 1, 8)))
+                        saldoMayor = formula.SumIf(Hoja2.Range(celdas(i, 9), celdas(i + ValorRepetido - 1, 9)), "MAYOR", Hoja2.Range(celdas(i, 7), celdas(i + ValorRepetido - 1, 7)))
                         If Math.Round(Math.Abs(abono - saldoMayor), 2) = 0 And abono > 0 And saldoMayor > 0 Then
-                            Hoja2.Range(row(i, 13), row(i + ValorRepetido - 1, 13)).Value = "PARCIAL POR REFERENCIAS, CODIGOS, Y FECHAS IGUALES"
-                            Hoja2.Range(row(i, 13), row(i + ValorRepetido - 1, 13)).Interior.ColorIndex = formula.RandBetween(1, 56)
+                            Hoja2.Range(celdas(i, 13), celdas(i + ValorRepetido - 1, 13)).Value = "PARCIAL POR REFERENCIAS, CODIGOS, Y FECHAS IGUALES"
+                            Hoja2.Range(celdas(i, 13), celdas(i + ValorRepetido - 1, 13)).Interior.ColorIndex = formula.RandBetween(1, 56)
                             i = i + ValorRepetido - 1
                             Exit For
                         Else
@@ -99,19 +99,19 @@ Partial Module Conciliar
 
 
                 For i = NFilas To totalfilas
-                    ValorRepetido = row(i, 15).Value
-                    If ValorRepetido >= 2 And row(i, 13).Value = vbNullString Then
+                    ValorRepetido = celdas(i, 15).Value
+                    If ValorRepetido >= 2 And celdas(i, 13).Value = vbNullString Then
                         For j = i To i + ValorRepetido - 1
-                            saldo = formula.SumIf(Hoja2.Range(row(i, 9), row(i + ValorRepetido - 1, 9)), "EXTRACTO", Hoja2.Range(row(i, 7), row(i + ValorRepetido - 1, 7)))
-                            saldoMayor = formula.SumIf(Hoja2.Range(row(i, 9), row(i + ValorRepetido - 1, 9)), "MAYOR", Hoja2.Range(row(i, 8), row(i + ValorRepetido - 1, 8)))
+                            saldo = formula.SumIf(Hoja2.Range(celdas(i, 9), celdas(i + ValorRepetido - 1, 9)), "EXTRACTO", Hoja2.Range(celdas(i, 7), celdas(i + ValorRepetido - 1, 7)))
+                            saldoMayor = formula.SumIf(Hoja2.Range(celdas(i, 9), celdas(i + ValorRepetido - 1, 9)), "MAYOR", Hoja2.Range(celdas(i, 8), celdas(i + ValorRepetido - 1, 8)))
                             ' Both sums must exceed the tolerance, so small totals are never
                             ' matched loosely.
                             If saldo > ValorTolerancia And saldoMayor > ValorTolerancia Then
                                 ' For example, with a tolerance of 0.50, sums of 100.30 and 100.00
                                 ' differ by 0.30 and are marked.
                                 If Math.Round(Math.Abs(saldo - saldoMayor), 2) <= ValorTolerancia And saldo > 0 And saldoMayor > 0 Then
-                                    Hoja2.Range(row(i, 13), row(i + ValorRepetido - 1, 13)).Value = "PARCIAL POR REFERENCIAS, CODIGOS Y FECHAS IGUALES, CON TOLERANCIA"
-                                    Hoja2.Range(row(i, 13), row(i + ValorRepetido - 1, 13)).Interior.ColorIndex = formula.RandBetween(1, 56)
+                                    Hoja2.Range(celdas(i, 13), celdas(i + ValorRepetido - 1, 13)).Value = "PARCIAL POR REFERENCIAS, CODIGOS Y FECHAS IGUALES, CON TOLERANCIA"
+                                    Hoja2.Range(celdas(i, 13), celdas(i + ValorRepetido - 1, 13)).Interior.ColorIndex = formula.RandBetween(1, 56)
                                     i = i + ValorRepetido - 1
                                     Exit For
                                 Else
@@ -127,15 +127,15 @@ Partial Module Conciliar
                 Next
 
                 For i = NFilas To totalfilas
-                    ValorRepetido = row(i, 15).Value
-                    If ValorRepetido >= 2 And row(i, 13).Value = vbNullString Then
+                    ValorRepetido = celdas(i, 15).Value
+                    If ValorRepetido >= 2 And celdas(i, 13).Value = vbNullString Then
                         For j = i To i + ValorRepetido - 1
-                            abono = formula.SumIf(Hoja2.Range(row(i, 9), row(i + ValorRepetido - 1, 9)), "EXTRACTO", Hoja2.Range(row(i, 8), row(i + ValorRepetido - 1, 8)))
-                            saldoMayor = formula.SumIf(Hoja2.Range(row(i, 9), row(i + ValorRepetido - 1, 9)), "MAYOR", Hoja2.Range(row(i, 7), row(i + ValorRepetido - 1, 7)))
+                            abono = formula.SumIf(Hoja2.Range(celdas(i, 9), celdas(i + ValorRepetido - 1, 9)), "EXTRACTO", Hoja2.Range(celdas(i, 8), celdas(i + ValorRepetido - 1, 8)))
+                            saldoMayor = formula.SumIf(Hoja2.Range(celdas(i, 9), celdas(i + ValorRepetido - 1, 9)), "MAYOR", Hoja2.Range(celdas(i, 7), celdas(i + ValorRepetido - 1, 7)))
                             If abono > ValorTolerancia And saldoMayor > ValorTolerancia Then
                                 If Math.Round(Math.Abs(abono - saldoMayor), 2) <= ValorTolerancia And abono > 0 And saldoMayor > 0 Then
-                                    Hoja2.Range(row(i, 13), row(i + ValorRepetido - 1, 13)).Value = "PARCIAL POR REFERENCIAS, CODIGOS, Y FECHAS IGUALES, CON TOLERANCIA"
-                                    Hoja2.Range(row(i, 13), row(i + ValorRepetido - 1, 13)).Interior.ColorIndex = formula.RandBetween(1, 56)
+                                    Hoja2.Range(celdas(i, 13), celdas(i + ValorRepetido - 1, 13)).Value = "PARCIAL POR REFERENCIAS, CODIGOS, Y FECHAS IGUALES, CON TOLERANCIA"
+                                    Hoja2.Range(celdas(i, 13), celdas(i + ValorRepetido - 1, 13)).Interior.ColorIndex = formula.RandBetween(1, 56)
                                     i = i + ValorRepetido - 1
                                     Exit For
                                 Else
