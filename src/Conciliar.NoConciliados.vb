@@ -6,11 +6,11 @@ Partial Module Conciliar
         ' is False or completo is True.
         Do While seguir = True And completo = False
             Globals.ThisWorkbook.Activate()
-            Dim wksMO As Excel.Worksheet
-            wksMO = Globals.ThisWorkbook.Worksheets("Conciliados")
-            Dim objCellsMO As Excel.Range
-            Dim wksMO2 As Excel.Worksheet
-            objCellsMO = Globals.ThisWorkbook.Application.Cells
+            Dim conciliados As Excel.Worksheet
+            conciliados = Globals.ThisWorkbook.Worksheets("Conciliados")
+            Dim celdas As Excel.Range
+            Dim noConciliados As Excel.Worksheet
+            celdas = Globals.ThisWorkbook.Application.Cells
             ' The last used row across columns A to O, taking the lowest filled cell of each
             ' column. Example: if A ends at row 120 and M at row 95, this is 120. A column with no
             ' data gives 1.
@@ -20,19 +20,19 @@ Partial Module Conciliar
             ' fails.
             Globals.ThisWorkbook.Worksheets("Conciliados").Copy(After:=Globals.ThisWorkbook.Sheets(Globals.ThisWorkbook.Worksheets.Count))
             Globals.ThisWorkbook.Worksheets(Globals.ThisWorkbook.Worksheets.Count).Name = "No Conciliados"
-            wksMO2 = Globals.ThisWorkbook.Worksheets("No Conciliados")
-            wksMO2.Cells.Clear()
+            noConciliados = Globals.ThisWorkbook.Worksheets("No Conciliados")
+            noConciliados.Cells.Clear()
             Globals.ThisWorkbook.Worksheets("Conciliados").Activate()
             ' The "=" criterion on field 13 (column M) keeps only rows whose M cell is blank, plus
             ' the header in row 1.
-            wksMO.Range(objCellsMO(1, 1), objCellsMO(totalfilas, 15)).AutoFilter(13, "=", Excel.XlAutoFilterOperator.xlAnd)
+            conciliados.Range(celdas(1, 1), celdas(totalfilas, 15)).AutoFilter(13, "=", Excel.XlAutoFilterOperator.xlAnd)
             ' Copying a filtered range copies only its visible rows.
-            wksMO.Range(objCellsMO(1, 1), objCellsMO(totalfilas, 15)).Copy()
+            conciliados.Range(celdas(1, 1), celdas(totalfilas, 15)).Copy()
             Globals.ThisWorkbook.Worksheets("No Conciliados").Activate()
             Globals.ThisWorkbook.Worksheets("No Conciliados").Cells(1, 1).Select()
             Globals.ThisWorkbook.Worksheets("No Conciliados").Paste()
-            wksMO.Columns("A:N").AutoFilter(Field:=13)
-            wksMO.Columns("A:N").AutoFilter()
+            conciliados.Columns("A:N").AutoFilter(Field:=13)
+            conciliados.Columns("A:N").AutoFilter()
             Exit Do
         Loop
     End Sub
@@ -41,25 +41,25 @@ Partial Module Conciliar
         Do While seguir = True And completo = False
             Globals.ThisWorkbook.Activate()
 
-            Dim wksMO As Excel.Worksheet
-            Dim wksFNR As Excel.Worksheet
-            wksMO = Globals.ThisWorkbook.Worksheets("Conciliados")
-            wksFNR = Globals.ThisWorkbook.Worksheets("No Conciliados")
+            Dim conciliados As Excel.Worksheet
+            Dim noConciliados As Excel.Worksheet
+            conciliados = Globals.ThisWorkbook.Worksheets("Conciliados")
+            noConciliados = Globals.ThisWorkbook.Worksheets("No Conciliados")
             Globals.ThisWorkbook.Worksheets("No Conciliados").Activate()
-            wksFNR.Columns("A:O").Select()
-            wksFNR.Sort.SortFields.Clear()
+            noConciliados.Columns("A:O").Select()
+            noConciliados.Sort.SortFields.Clear()
             ' Keys are applied in the order added, so J is the primary key and E is the last
             ' tie-breaker.
-            wksFNR.Sort.SortFields.Add(wksFNR.Columns("J:J"), , Excel.XlSortOrder.xlAscending, , Excel.XlSortDataOption.xlSortNormal)
-            wksFNR.Sort.SortFields.Add(wksFNR.Columns("A:A"), , Excel.XlSortOrder.xlAscending, , Excel.XlSortDataOption.xlSortNormal)
-            wksFNR.Sort.SortFields.Add(wksFNR.Columns("I:I"), , Excel.XlSortOrder.xlAscending, , Excel.XlSortDataOption.xlSortNormal)
-            wksFNR.Sort.SortFields.Add(wksFNR.Columns("B:B"), , Excel.XlSortOrder.xlAscending, , Excel.XlSortDataOption.xlSortNormal)
-            wksFNR.Sort.SortFields.Add(wksFNR.Columns("C:C"), , Excel.XlSortOrder.xlAscending, , Excel.XlSortDataOption.xlSortNormal)
-            wksFNR.Sort.SortFields.Add(wksFNR.Columns("H:H"), , Excel.XlSortOrder.xlAscending, , Excel.XlSortDataOption.xlSortNormal)
-            wksFNR.Sort.SortFields.Add(wksFNR.Columns("D:D"), , Excel.XlSortOrder.xlAscending, , Excel.XlSortDataOption.xlSortNormal)
-            wksFNR.Sort.SortFields.Add(wksFNR.Columns("E:E"), , Excel.XlSortOrder.xlAscending, , Excel.XlSortDataOption.xlSortNormal)
-            With wksFNR.Sort
-                .SetRange(wksFNR.Columns("A:O"))
+            noConciliados.Sort.SortFields.Add(noConciliados.Columns("J:J"), , Excel.XlSortOrder.xlAscending, , Excel.XlSortDataOption.xlSortNormal)
+            noConciliados.Sort.SortFields.Add(noConciliados.Columns("A:A"), , Excel.XlSortOrder.xlAscending, , Excel.XlSortDataOption.xlSortNormal)
+            noConciliados.Sort.SortFields.Add(noConciliados.Columns("I:I"), , Excel.XlSortOrder.xlAscending, , Excel.XlSortDataOption.xlSortNormal)
+            noConciliados.Sort.SortFields.Add(noConciliados.Columns("B:B"), , Excel.XlSortOrder.xlAscending, , Excel.XlSortDataOption.xlSortNormal)
+            noConciliados.Sort.SortFields.Add(noConciliados.Columns("C:C"), , Excel.XlSortOrder.xlAscending, , Excel.XlSortDataOption.xlSortNormal)
+            noConciliados.Sort.SortFields.Add(noConciliados.Columns("H:H"), , Excel.XlSortOrder.xlAscending, , Excel.XlSortDataOption.xlSortNormal)
+            noConciliados.Sort.SortFields.Add(noConciliados.Columns("D:D"), , Excel.XlSortOrder.xlAscending, , Excel.XlSortDataOption.xlSortNormal)
+            noConciliados.Sort.SortFields.Add(noConciliados.Columns("E:E"), , Excel.XlSortOrder.xlAscending, , Excel.XlSortDataOption.xlSortNormal)
+            With noConciliados.Sort
+                .SetRange(noConciliados.Columns("A:O"))
                 .Header = Excel.XlYesNoGuess.xlYes
                 .MatchCase = False
                 .Orientation = Excel.XlSortOrientation.xlSortColumns
@@ -68,10 +68,10 @@ Partial Module Conciliar
             End With
             ' Columns shift left after each delete. After J:L goes, the old O sits in L, so the
             ' next line removes the original O, and the old M and N become J and K.
-            wksMO.Columns("J:L").Delete()
-            wksMO.Columns("L").Delete()
+            conciliados.Columns("J:L").Delete()
+            conciliados.Columns("L").Delete()
             ' This must run after Apply, because column J is the first sort key.
-            wksFNR.Columns("J:O").Delete()
+            noConciliados.Columns("J:O").Delete()
             Exit Do
         Loop
     End Sub
