@@ -21,8 +21,6 @@ Partial Module Conciliar
 
             Dim rangoconciliados As Excel.Range
             rangoconciliados = Globals.ThisWorkbook.Worksheets("Conciliados").Cells
-            Dim hojaconciliados As Excel.Worksheet
-            hojaconciliados = Globals.ThisWorkbook.Worksheets("Conciliados")
 
             Globals.ThisWorkbook.Worksheets("Conciliados").Activate()
 
